@@ -209,4 +209,8 @@ Partial Public Class CountAndPaint
         Me.DrawCommonMainFrame(e.Graphics)
         Me.DrawCommonButtons(e.Graphics)
     End Sub
+    Private Sub SetupForm()
+        'PENDING: written by the mix owner
+    End Sub
+
 End Class

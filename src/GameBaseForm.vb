@@ -417,7 +417,7 @@ Public Class GameBaseForm
     End Function
 
 
-    Public Sub ToogleCommonButtons(ByVal aStopBtn As Boolean, ByVal aNextBtn As Boolean, ByVal aSaveBtn As Boolean, ByVal aPrintBtn As Boolean)
+    Public Sub ToogleCommonButtons(ByVal aStopBtn As Boolean, ByVal aNextBtn As Boolean, Optional ByVal aSaveBtn As Boolean = False, Optional ByVal aPrintBtn As Boolean = False)
         ' Stop button visibility always follows the profile setting for this mix.
         m_StopBtn.m_bVisible = g_Profile.m_GameStopBtn(GetMixID())
         m_NextBtn.m_bVisible = aNextBtn
@@ -622,7 +622,7 @@ Public Class GameBaseForm
         Next
     End Sub
 
-    Public Sub ToogleCommonExtras(ByVal aStar As Boolean, ByVal aMascot As Boolean)
+    Public Sub ToogleCommonExtras(ByVal aStar As Boolean, Optional ByVal aMascot As Boolean = False)
         For Each pStar As SpriteClass In m_StarList
             pStar.m_bVisible = aStar
             pStar.m_bActive = aStar

@@ -394,4 +394,8 @@ Public Class HangBird
 
     End Sub
 
+    Private Sub SetupForm()
+        'PENDING: written by the mix owner
+    End Sub
+
 End Class

@@ -445,4 +445,8 @@ Public Class Memory
 
         m_SelectListBtn.Draw(e.Graphics, False)
     End Sub
+    Private Sub SetupCards()
+        'PENDING: written by the mix owner
+    End Sub
+
 End Class

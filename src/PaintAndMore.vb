@@ -1094,4 +1094,8 @@ Public Class PaintAndMore : Inherits GameBaseForm
         m_PlayStopBtn.Draw(e.Graphics, False)
     End Sub
 
+    Private Sub Paint_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        'PENDING: written by the mix owner
+    End Sub
+
 End Class

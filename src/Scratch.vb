@@ -211,4 +211,8 @@ Partial Public Class Scratch
     End Sub
 
 
+    Private Sub SetupScratchAreas()
+        'PENDING: written by the mix owner
+    End Sub
+
 End Class

@@ -1029,6 +1029,13 @@ Public Class SpriteClass
 
     End Sub
 
+    Public Sub DrawAt(ByRef aGraphics As Graphics, ByVal aX As Single, ByVal aY As Single)
+
+        'Draws the sprite at its own size with its top-left at (aX, aY), keeping its own position
+        DrawAt(aGraphics, New RectangleF(aX, aY, m_Rect.Width, m_Rect.Height))
+
+    End Sub
+
     Public Sub DrawString(ByRef aGraphics As Graphics, Optional ByVal aDrawBgIfHidden As Boolean = False)
 
         'May 2012 - non-visible text should be ignored
@@ -1174,7 +1181,7 @@ Public Class SpriteClass
 
     End Sub
 
-    Public Sub StopAnim(ByVal aSetFirstFrame As Boolean)
+    Public Sub StopAnim(Optional ByVal aSetFirstFrame As Boolean = True)
 
         If Me.m_Timer IsNot Nothing Then m_Timer.Stop()
 

@@ -557,4 +557,8 @@ Public Class TreePuzzle
         DrawCommonButtons(e.Graphics)
     End Sub
 
+    Private Sub SetupForm()
+        'PENDING: written by the mix owner
+    End Sub
+
 End Class

@@ -545,4 +545,8 @@ Public Class HiddenLetter
 
         NewGameTimer.Start()
     End Sub
+    Private Sub SetupDefaultPositions()
+        'PENDING: written by the mix owner
+    End Sub
+
 End Class
