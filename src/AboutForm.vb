@@ -1,6 +1,7 @@
 Public Class AboutForm
 
     Private Sub AboutForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Me.Bounds = Screen.PrimaryScreen.Bounds
 
         '
         'Scale graphics
@@ -86,10 +87,10 @@ Public Class AboutForm
         Me.Close()
     End Sub
     Private Sub StopBtn_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopBtn.MouseEnter
-        StopBtn.BackgroundImage = Image.FromFile(AppPath() & "gfx\buttons\stop1.png")
+        StopBtn.BackgroundImage = Image.FromFile(FilePath(AppPath() & "gfx\buttons\stop1.png"))
     End Sub
 
     Private Sub StopBtn_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopBtn.MouseLeave
-        StopBtn.BackgroundImage = Image.FromFile(AppPath() & "gfx\buttons\stop0.png")
+        StopBtn.BackgroundImage = Image.FromFile(FilePath(AppPath() & "gfx\buttons\stop0.png"))
     End Sub
 End Class

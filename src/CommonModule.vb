@@ -31,6 +31,14 @@ Module CommonModule
 
     End Function
 
+    Public Function FilePath(ByVal aPath As String) As String
+
+        ' Image files are opened by the graphics library itself, which takes only this system's
+        ' folder separator, unlike the file functions.
+        FilePath = aPath.Replace("\"c, IO.Path.DirectorySeparatorChar)
+
+    End Function
+
     Public Sub CleanUpSpriteList(ByRef aSpriteList As List(Of SpriteClass))
 
         Dim SpriteItem As SpriteClass

@@ -108,12 +108,12 @@ Public Class Crossword
         m_MaxFontSize = 0
 
         aPath = AppPath() & "gfx\" & "crossword\"
-        gTurnRightImage.Load(aPath & "turnright.png")
-        gTurnDownImage.Load(aPath & "turndown.png")
-        gGoRightImage.Load(aPath & "goright.png")
-        gGoDownImage.Load(aPath & "godown.png")
-        gEditRightImage.Load(aPath & "editright.png")
-        gEditDownImage.Load(aPath & "editdown.png")
+        gTurnRightImage.Load(FilePath(aPath & "turnright.png"))
+        gTurnDownImage.Load(FilePath(aPath & "turndown.png"))
+        gGoRightImage.Load(FilePath(aPath & "goright.png"))
+        gGoDownImage.Load(FilePath(aPath & "godown.png"))
+        gEditRightImage.Load(FilePath(aPath & "editright.png"))
+        gEditDownImage.Load(FilePath(aPath & "editdown.png"))
 
     End Sub
     Public Sub InitCross(ByVal aCrossType As String)
@@ -288,14 +288,14 @@ Public Class Crossword
                 Dim aPath1 As String = g_ImagePath & gCrossGrid(i).imageStr
                 Dim aPath2 As String = g_ImagePath & gCrossGrid(i).imageStr
                 If System.IO.File.Exists(aPath1) Then
-                    gCrossGrid(i).m_Image = New Bitmap(aPath1)
+                    gCrossGrid(i).m_Image = New Bitmap(FilePath(aPath1))
                     gCrossGrid(i).LoadAnimation(gCrossGrid(i).imageStr)
 
 
                 ElseIf System.IO.File.Exists(aPath2) Then
-                    gCrossGrid(i).m_Image = New Bitmap(aPath2)
+                    gCrossGrid(i).m_Image = New Bitmap(FilePath(aPath2))
                 Else
-                    gCrossGrid(i).m_Image = New Bitmap(AppPath() & "gfx\crossword\missing.bmp")
+                    gCrossGrid(i).m_Image = New Bitmap(FilePath(AppPath() & "gfx\crossword\missing.bmp"))
                 End If
             End If
 

@@ -48,6 +48,7 @@ Public Class GameBaseForm
 
     Private Sub GameBaseForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Icon = My.Resources.icon
+        Me.Bounds = Screen.PrimaryScreen.Bounds
 
         'Compute borders in pixels
         m_ILowHeight *= Me.ClientRectangle.Height
@@ -256,6 +257,8 @@ Public Class GameBaseForm
         For Each dra In diar1
             m_ThemeList.Add(dra.FullName)
         Next dra
+        ' Theme indexes count in name order, whatever order the file system lists them in
+        m_ThemeList.Sort(StringComparer.OrdinalIgnoreCase)
     End Sub
 
     Private Sub LoadEndMusic()

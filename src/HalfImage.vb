@@ -232,7 +232,7 @@ Public Class HalfImage
     Private Sub CutOutImage(ByVal aCutLeft As Boolean, ByVal aBmpPath As String, ByRef aSprite As SpriteClass)
 
         'Load the origianl image
-        Dim theBmp As New Bitmap(aBmpPath)
+        Dim theBmp As New Bitmap(FilePath(aBmpPath))
 
         'Create a new bitmap with the same size
         Dim g As Graphics = Graphics.FromImage(theBmp)

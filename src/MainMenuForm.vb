@@ -18,6 +18,7 @@ Public Class MainMenuForm
     Private Sub MainMenuForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Set taskbar
         Me.Icon = My.Resources.icon
+        Me.Bounds = Screen.PrimaryScreen.Bounds
         '
         Me.SuspendLayout()
         '
@@ -54,7 +55,7 @@ Public Class MainMenuForm
         m_Background.Load(AppPath() & "gfx\menu\mainmenu.png", g_WPerc, g_HPerc, Me)
         m_Background.CenterRect(Me.ClientRectangle)
         ' The title file name starts with g_Lang, so each language needs its own image.
-        TitlePic.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\menu\" & g_Lang & "title.png")
+        TitlePic.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\menu\" & g_Lang & "title.png"))
 
         m_OwlAnim.LoadFiles(AppPath() & "gfx\menu\", "owlanim*.png", Me, 250)
         m_PenguinAnim.LoadFiles(AppPath() & "gfx\menu\", "penguinanim*.png", Me, 250)
@@ -198,11 +199,11 @@ Public Class MainMenuForm
 
     Private Sub StopBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopBtn.MouseEnter
         ' The 1 image is shown on hover and the 0 image on leave.
-        StopBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\stop1.png")
+        StopBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\stop1.png"))
     End Sub
 
     Private Sub StopBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopBtn.MouseLeave
-        StopBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\stop0.png")
+        StopBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\stop0.png"))
     End Sub
 
     '
@@ -211,11 +212,11 @@ Public Class MainMenuForm
     End Sub
 
     Private Sub SettingsBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SettingsBtn.MouseEnter
-        SettingsBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\settings1.png")
+        SettingsBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\settings1.png"))
     End Sub
 
     Private Sub SettingsBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SettingsBtn.MouseLeave
-        SettingsBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\settings0.png")
+        SettingsBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\settings0.png"))
     End Sub
 
     '
@@ -225,11 +226,11 @@ Public Class MainMenuForm
     End Sub
 
     Private Sub ProfileBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProfileBtn.MouseEnter
-        ProfileBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\profile1.png")
+        ProfileBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\profile1.png"))
     End Sub
 
     Private Sub ProfileBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProfileBtn.MouseLeave
-        ProfileBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\profile0.png")
+        ProfileBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\profile0.png"))
     End Sub
 
     '
@@ -253,11 +254,11 @@ Public Class MainMenuForm
     End Sub
 
     Private Sub MusicBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MusicBtn.MouseEnter
-        MusicBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\music1.png")
+        MusicBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\music1.png"))
     End Sub
 
     Private Sub MusicBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MusicBtn.MouseLeave
-        MusicBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\music0.png")
+        MusicBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\music0.png"))
     End Sub
 #End Region
 

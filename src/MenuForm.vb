@@ -30,6 +30,7 @@ Public Class MenuForm
 
     Private Sub Menu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.Icon = My.Resources.icon
+        Me.Bounds = Screen.PrimaryScreen.Bounds
 
         'Load title
         LoadTitles(AppPath() & "lang\" & g_Lang & "\mixtitles.txt", m_TitleList, 5)

@@ -35,6 +35,7 @@ Public Class OptionsForm
     'End of Declarations
 
     Private Sub OptionsForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Me.Bounds = Screen.PrimaryScreen.Bounds
         Me.SuspendLayout()
         ' Set before SetupForm so the label is centered using the width of its real text.
         InfoLabel.Text = GetLangString(10)
@@ -290,13 +291,13 @@ Public Class OptionsForm
     End Sub
 
     Private Sub StopBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopBtn.MouseEnter
-        StopBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\gamestop1.png")
+        StopBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\gamestop1.png"))
         InfoLabel.Text = GetLangString(21)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
     End Sub
 
     Private Sub StopBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopBtn.MouseLeave
-        StopBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\gamestop0.png")
+        StopBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\gamestop0.png"))
 
     End Sub
 
@@ -320,14 +321,14 @@ Public Class OptionsForm
     End Sub
 
     Private Sub LockBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LockBtn.MouseEnter
-        LockBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\lock1.png")
+        LockBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\lock1.png"))
         InfoLabel.Text = GetLangString(22)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
 
     End Sub
 
     Private Sub LockBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LockBtn.MouseLeave
-        LockBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\lock0.png")
+        LockBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\lock0.png"))
 
     End Sub
 
@@ -341,14 +342,14 @@ Public Class OptionsForm
     End Sub
 
     Private Sub ManualBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManualBtn.MouseEnter
-        ManualBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\manual1.png")
+        ManualBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\manual1.png"))
         InfoLabel.Text = GetLangString(23)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
 
     End Sub
 
     Private Sub ManualBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManualBtn.MouseLeave
-        ManualBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\manual0.png")
+        ManualBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\manual0.png"))
 
     End Sub
 
@@ -361,13 +362,13 @@ Public Class OptionsForm
     End Sub
 
     Private Sub GuideBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GuideBtn.MouseEnter
-        GuideBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\guide1.png")
+        GuideBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\guide1.png"))
         InfoLabel.Text = GetLangString(24)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
     End Sub
 
     Private Sub GuideBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GuideBtn.MouseLeave
-        GuideBtn.BackgroundImage = Bitmap.FromFile(AppPath() & "gfx\buttons\guide0.png")
+        GuideBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\guide0.png"))
 
     End Sub
 

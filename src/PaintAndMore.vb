@@ -808,7 +808,7 @@ Public Class PaintAndMore : Inherits GameBaseForm
             For i = 0 To NUM_FRAMES - 1
                 rf = sr.ReadLine()
                 If (System.IO.File.Exists(dir & rf)) Then
-                    img = Bitmap.FromFile(dir & rf)
+                    img = Bitmap.FromFile(FilePath(dir & rf))
                     m_DrawImage(i) = New Bitmap(m_DrawArea.Width, m_DrawArea.Height)
                     m_DrawGfx = Graphics.FromImage(m_DrawImage(i))
                     m_DrawGfx.DrawImage(img, 0, 0, m_DrawArea.Width, m_DrawArea.Height)
@@ -884,7 +884,7 @@ Public Class PaintAndMore : Inherits GameBaseForm
             For Each img In m_DrawImage
                 If (img IsNot Nothing) Then
                     ln = aFileName & "-" & i.ToString & ".png"
-                    img.Save(dir & ln, Imaging.ImageFormat.Png)
+                    img.Save(FilePath(dir & ln), Imaging.ImageFormat.Png)
                     s.WriteLine(ln)
                 Else
                     s.WriteLine("")

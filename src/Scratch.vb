@@ -49,7 +49,7 @@ Partial Public Class Scratch
 
         'set up background image from file.  
         m_ScratchBitmap = New Bitmap(CInt(800 * g_HPerc), CInt(600 * g_HPerc))
-        Dim aSurface As New Bitmap(AppPath() & "gfx\scratch\surface.png")
+        Dim aSurface As New Bitmap(FilePath(AppPath() & "gfx\scratch\surface.png"))
         ' The surface image is stretched to fill the whole scratch bitmap.
         Dim g As Graphics = Graphics.FromImage(m_ScratchBitmap)
         g.DrawImage(aSurface, 0, 0, m_ScratchBitmap.Width, m_ScratchBitmap.Height)

@@ -4,6 +4,7 @@ Public Class SplashForm
         Me.Icon = My.Resources.Resources.icon
         Me.WindowState = FormWindowState.Maximized
         Me.CenterToScreen()
+        Me.Bounds = Screen.PrimaryScreen.Bounds
 
         LicenceNameLabel.Text = ""
 

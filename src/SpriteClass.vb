@@ -136,7 +136,7 @@ Public Class SpriteClass
 
         Try
 
-            aOldImage = New Bitmap(aPath)
+            aOldImage = New Bitmap(FilePath(aPath))
             ' Both dimensions are scaled by aHPerc, so the aspect ratio is kept. For example, a
             ' 200x100 file at 0.5 becomes 100x50.
             aNewImage = New Bitmap(CInt(aOldImage.Width * aHPerc), CInt(aOldImage.Height * aHPerc))
@@ -197,6 +197,8 @@ Public Class SpriteClass
         'Loads every file of the folder that matches the search pattern as a frame
 
         Dim aFiles As String() = IO.Directory.GetFiles(aDirPath, aFilePart)
+        ' Frames play in name order, whatever order the file system lists them in
+        Array.Sort(aFiles, StringComparer.OrdinalIgnoreCase)
         Dim aFile As String
 
         For Each aFile In aFiles
@@ -854,7 +856,7 @@ Public Class SpriteClass
     Public Sub SetTextPattern(ByVal aPatternFile As String)
 
         Me.ClearItem(m_TextBrush)
-        m_TextBrush = New TextureBrush(Image.FromFile(aPatternFile))
+        m_TextBrush = New TextureBrush(Image.FromFile(FilePath(aPatternFile)))
         ' Makes DrawString draw through a path so the texture brush fills the glyphs.
         m_bTextPattern = True
 

@@ -11,9 +11,11 @@ Public Class StartForm
         ' client size.
         Me.WindowState = FormWindowState.Maximized
         Me.CenterToScreen()
+        ' Under Mono a maximized form keeps its designer size until shown; the screen's is taken here.
+        Me.Bounds = Screen.PrimaryScreen.Bounds
 
         If Language.CheckDataPath() = False Then
-            Me.Close()
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             Return
         End If
 
@@ -28,7 +30,7 @@ Public Class StartForm
 
         ' Cancel on the splash ends the program before any profile is loaded.
         If SplashForm.ShowDialog(Me) = Windows.Forms.DialogResult.Cancel Then
-            Me.Close()
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             Return
         End If
         SplashForm.Dispose()
@@ -67,7 +69,9 @@ Public Class StartForm
             Loop
         Loop
 
-        Me.Close()
+        ' Closing is left to the message loop: a form closed inside its own Load ends Application.Run
+        ' in an error under Mono.
+        Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
 
     End Sub
 

@@ -60,7 +60,7 @@ Public Class WordDataClass
 
         ' A missing file leaves imagePic as Nothing.
         If IO.File.Exists(g_ImagePath + aFileName) Then
-            imagePic = Drawing.Image.FromFile(g_ImagePath + aFileName)
+            imagePic = Drawing.Image.FromFile(FilePath(g_ImagePath + aFileName))
         End If
     End Sub
 
