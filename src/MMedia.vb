@@ -162,7 +162,7 @@ Public Class MMedia
         Dim NumericString As Long = 0
 
         ' Length is read in milliseconds. An unparseable reply gives 0.
-        ErrMsg(mciSendString("Set " & m_Alias & " time format milliseconds", Nothing, 0, IntPtr.Zero))
+        ErrMsg(mciSendString("Set " & m_Alias & " time format milliseconds", "", 0, IntPtr.Zero))
         ErrMsg(mciSendString("Status " & m_Alias & " length", ReturnString, Len(ReturnString), IntPtr.Zero))
         ReturnString = Trim(ReturnString)
 
