@@ -112,6 +112,7 @@ Public Class TeddyDress
         Dim dir As New DirectoryInfo(AppPath() + "gfx\teddydress\backgrounds")
         Dim info As FileInfo
         Dim infos() As FileInfo = dir.GetFiles("*.png")
+        Array.Sort(infos, Function(x, y) String.Compare(x.Name, y.Name, StringComparison.OrdinalIgnoreCase))
         For Each info In infos
             m_BgList.Add(info.FullName)
         Next
@@ -138,6 +139,7 @@ Public Class TeddyDress
         ' Only files whose names start with the type prefix are picked up. m_Text keeps the full
         ' path so AddDressPart can load a worn copy and skip a repeat.
         Dim infos() As FileInfo = dir.GetFiles(aTypeStr + "*.png")
+        Array.Sort(infos, Function(x, y) String.Compare(x.Name, y.Name, StringComparison.OrdinalIgnoreCase))
         For Each info In infos
             Dim sprite As New SpriteClass
             sprite.Load(info.FullName, g_WPerc, g_HPerc, Me)
@@ -511,6 +513,8 @@ Public Class TeddyDress
             If dia.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Dim image As Bitmap
                 Dim print As New PrintFormClass
+                ' The form is repainted first, so the dialog just closed is not in the picture.
+                Me.Refresh()
                 image = print.GetFormImage(Me)
                 ' Only a lowercase ".bmp" ending selects BMP. Any other name is written as PNG.
                 If dia.FileName.EndsWith(".bmp") Then
