@@ -7,4 +7,5 @@ Xvfb :77 -screen 0 1600x900x24 >/dev/null 2>&1 &
 XVFB=$!
 trap 'kill $XVFB' EXIT
 sleep 1
+bash print.sh
 DISPLAY=:77 MONO_IOMAP=all mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe tests/bin/Debug/net48/tests.dll -noshadow

@@ -71,7 +71,7 @@ Public Class AboutForm
             Graphics.Top = GraphicsHeader.Bottom
             Graphics.Left = (Me.ClientRectangle.Width * 0.45 - Graphics.Width * 0.5)
 
-            HeaderFont.Dispose()
+            ' HeaderFont stays undisposed: the labels above draw with it for as long as they live.
         End With
 
     End Sub

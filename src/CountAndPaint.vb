@@ -79,6 +79,7 @@ Partial Public Class CountAndPaint
 
         Dim aDirInfo As New System.IO.DirectoryInfo(m_ThemePath)
         Dim aFileList() As System.IO.FileInfo = aDirInfo.GetFiles(m_ThemeName + "*.png")
+        Array.Sort(aFileList, Function(a, b) StringComparer.OrdinalIgnoreCase.Compare(a.Name, b.Name))
         For Each aFile As System.IO.FileInfo In aFileList
             m_Image.Load(aFile.FullName, g_WPerc, g_HPerc, Me)
         Next
@@ -209,8 +210,27 @@ Partial Public Class CountAndPaint
         Me.DrawCommonMainFrame(e.Graphics)
         Me.DrawCommonButtons(e.Graphics)
     End Sub
+
+    '-----------------------------------------------------------------------------
     Private Sub SetupForm()
-        'PENDING: written by the mix owner
+        ' No main frame: the base took gfx\countandpaint\frame.png as it, and that frame belongs
+        ' round the picture only.
+        SetupCommonInterface(Me, False)
+        ToogleCommonButtons(g_Profile.m_GameStopBtn(GetMixID), g_Profile.m_NextBtn(GetMixID), False, False)
+        ' No stars: a finished picture ends with the mascot reward (NewGameTimer Tag 1).
+        ToogleCommonExtras(False, g_Profile.m_Mascot(GetMixID))
+        m_Background.SetRect(Me.ClientRectangle)
+
+        ' The picture fits in half the width and 48% of the height from (10%, 15%). Its frame
+        ' (15% wider, 35% taller) then spans x 6% to 64% and y 6.6% to 71.4% at most, clear of
+        ' the stop button and of the numbers row at 80%.
+        m_ImageRect = New Rectangle(Me.ClientRectangle.Width * 0.1, Me.ClientRectangle.Height * 0.15, _
+                                    Me.ClientRectangle.Width * 0.5, Me.ClientRectangle.Height * 0.48)
+        ' The sum sits right of the frame, up to the side band: (1040, 180, 420, 315) at 1600x900.
+        m_MathRect.X = m_ImageRect.Right + Me.ClientRectangle.Width * 0.05
+        m_MathRect.Y = Me.ClientRectangle.Height * 0.2
+        m_MathRect.Width = Me.ClientRectangle.Width - m_MathRect.X - m_ISideWidth
+        m_MathRect.Height = Me.ClientRectangle.Height * 0.35
     End Sub
 
 End Class

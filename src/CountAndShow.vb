@@ -162,8 +162,8 @@ Public Class CountAndShow
         'load files
         Dim dir As New IO.DirectoryInfo(m_ThemePath)
         Dim files() As IO.FileInfo = dir.GetFiles(m_ThemeName + "*.png")
-        ' Every file starting with the theme name becomes one frame, in the order GetFiles returns
-        ' them.
+        Array.Sort(files, Function(a, b) StringComparer.OrdinalIgnoreCase.Compare(a.Name, b.Name))
+        ' Every file starting with the theme name becomes one frame, in name order.
         For Each m_File As IO.FileInfo In files
             m_Image.Load(m_File.FullName, g_WPerc, g_HPerc, Me)
         Next

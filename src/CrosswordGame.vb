@@ -127,7 +127,7 @@ Public Class CrosswordGame
         SetHelpLetters()
 
         m_CrossIndex += 1
-        If m_CrossIndex >= CrossCommon.gCrossFiles.Count Then m_CrossIndex = 1
+        If m_CrossIndex > CrossCommon.gCrossFiles.Count Then m_CrossIndex = 1
 
         m_IsBusy = False
         Refresh()

@@ -115,6 +115,7 @@ Public Class DottedLetter
         m_Image.Load(AppPath() & "gfx\images\" & m_WordData.imageStr, g_WPerc, g_HPerc, Me)
         Call m_Image.SetHeight(ClientRectangle.Height * 0.4, True)
         m_Image.LoadSpeech(g_SpeechPath & m_WordData.speech)
+        m_Image.LoadSound(AppPath() & "sfx\images\" & m_WordData.sfx)
         Call m_Image.CenterRectX(ClientRectangle)
         Call m_Image.SetPos(m_Image.m_Rect.X, ClientRectangle.Height * 0.12)
 

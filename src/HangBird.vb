@@ -90,6 +90,7 @@ Public Class HangBird
         Dim imageStr = AppPath() & "gfx\images\" & m_WordData.imageStr
         m_Image.Load(imageStr, g_WPerc, g_HPerc, Me)
         m_Image.LoadSpeech(g_SpeechPath & m_WordData.speech)
+        m_Image.LoadSound(AppPath() & "sfx\images\" & m_WordData.sfx)
         m_Image.PlaceInRect(New RectangleF(ClientRectangle.Width * 0.5, m_ITopHeight, ClientRectangle.Width * 0.5, ClientRectangle.Height * 0.2), 0, True)
         m_Image.m_bTextVisible = True
         ' At level 0 the picture is a hint. At higher levels it stays hidden until ShowWord.
@@ -395,7 +396,18 @@ Public Class HangBird
     End Sub
 
     Private Sub SetupForm()
-        'PENDING: written by the mix owner
+        SetupCommonInterface(Me)
+        ToogleCommonButtons(g_Profile.m_GameStopBtn(GetMixID()) <> 0, g_Profile.m_NextBtn(GetMixID()) <> 0, False, False)
+        ToogleCommonExtras(g_Profile.m_Star(GetMixID()) <> 0, g_Profile.m_Mascot(GetMixID()) <> 0)
+
+        ' The bird stands in the left half, between the top band and the letter row at 0.75H.
+        m_AnimRect = New Rectangle(CInt(m_ISideWidth), CInt(m_ITopHeight), _
+            CInt(ClientRectangle.Width * 0.5 - m_ISideWidth), CInt(ClientRectangle.Height * 0.75 - m_ITopHeight))
+        m_BuildAnim.PlaceInRect(m_AnimRect, 0, True)
+        m_BuildAnim.m_Rect.X = m_ISideWidth
+        m_EndAnim.PlaceInRect(m_AnimRect, 0, True)
+        m_EndAnim.m_Rect.X = m_ISideWidth
+        m_EndAnim.m_bVisible = False
     End Sub
 
 End Class

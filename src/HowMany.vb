@@ -38,6 +38,7 @@ Public Class HowMany
 
         m_Background.Load(AppPath() & "gfx\howmany\background.png", g_WPerc, g_HPerc, Me)
         LoadInterfaceNumbers()
+        LoadMascotAnim("speecha")
 
     End Sub
     Private Sub LoadSfx()
@@ -290,7 +291,9 @@ Public Class HowMany
         ' Clicking a picture only plays its sound and never counts as an answer.
         For Each aImage As SpriteClass In m_Images
             If aImage.IsUnder(e.X, e.Y) Then
-                aImage.PlaySound()
+                ' Only the speech path was set in CreateImages, so it is opened here.
+                aImage.LoadSpeech(aImage.m_Speech)
+                aImage.PlaySpeech()
                 Exit Sub
             End If
         Next

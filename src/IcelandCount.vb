@@ -32,6 +32,7 @@ Public Class IcelandCount
 
         m_Background.Load(AppPath() & "gfx\icelandcount\background.png", g_WPerc, g_HPerc, Me)
         LoadInterfaceNumbers()
+        LoadMascotAnim("speecha")
 
     End Sub
     Private Sub LoadSfx()
@@ -134,7 +135,7 @@ Public Class IcelandCount
 
         For Each aImage As SpriteClass In m_Images
             If aImage.IsUnder(e.X, e.Y) Then
-                aImage.PlaySound()
+                aImage.PlaySpeech()
                 Exit Sub
             End If
         Next

@@ -134,6 +134,9 @@ Public Class LetterMaze
 
         m_LetterSnd.CloseMedia()
 
+        ' The help setting turned off in Load belongs to the profile; give it back.
+        g_Profile.m_HelpSpeech(GetMixID()) = m_UseSpeech
+
     End Sub
 
     Private Sub StopTimers()

@@ -70,6 +70,7 @@ Public Class LetterTrain
     End Sub
 
     Private Sub LoadSfx()
+        m_LetterSpeechPath = g_SpeechLetterPath
         m_IntroMusic.OpenMedia(AppPath() & "music\lettertrain\introtrain.wav")
         m_CorrectSnd.OpenMedia(AppPath() & "sfx\lettertrain\correct.wav")
         m_WrongSnd.OpenMedia(AppPath() & "sfx\lettertrain\wrong.wav")
@@ -177,7 +178,6 @@ Public Class LetterTrain
         m_DoneTimer.Interval = 1200
         ' Starts with only 5% of the train showing at the left edge.
         m_Train.m_Rect.X = -m_Train.m_Rect.Width * 0.95
-        m_Train.m_XMov = m_TrainSpeed
         m_Train.ResetTimer()
         m_Train.m_bVisible = True
 
@@ -221,6 +221,7 @@ Public Class LetterTrain
         If (g_Profile.m_Level(GetMixID) = 2) Then
             m_TrainSpeed = 50
         End If
+        m_Train.m_XMov = m_TrainSpeed
         AnimTimer.Interval = 100
         ' Tag 0 only before the first round, so only that one waits m_HelpSpeech.Length plus 1500
         ' ms more.
@@ -235,7 +236,7 @@ Public Class LetterTrain
     Private Sub SetDefaultLetterSpeech(ByRef aLetterColl As Collection)
         Dim oneSprite As SpriteClass
         For Each oneSprite In aLetterColl
-            oneSprite.m_Speech = m_LetterSpeechPath & oneSprite.m_Text & "1.wav"
+            oneSprite.LoadSpeech(m_LetterSpeechPath & oneSprite.m_Text & "1.wav")
         Next
     End Sub
 

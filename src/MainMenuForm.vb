@@ -29,8 +29,9 @@ Public Class MainMenuForm
         '
         Me.ResumeLayout()
         '
+        ' Opened whatever the setting, so the music-off button can play it later.
+        m_IntroMusic.OpenMedia(AppPath() & "sfx\menu\mainintro.wav")
         If g_Profile.m_Music(0) = 1 Then
-            m_IntroMusic.OpenMedia(AppPath() & "sfx\menu\mainintro.wav")
             m_IntroMusic.PlayMedia(False, False)
             '
             MusicOffBtn.Visible = False

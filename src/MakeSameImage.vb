@@ -136,6 +136,7 @@ Public Class MakeSameImage
         ' Each piece pairs with the next two lines of the theme's data file, so the pairing
         ' depends on the order GetFiles returns. .NET does not promise that order is sorted.
         itemFiles = themeDir.GetFiles("item*.png")
+        Array.Sort(itemFiles, Function(x, y) StringComparer.OrdinalIgnoreCase.Compare(x.Name, y.Name))
 
         Dim i As Integer = 0
 

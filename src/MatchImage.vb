@@ -48,6 +48,9 @@ Public Class MatchImage : Inherits GameBaseForm
 
         FileList1 = DirInfo1.GetFiles("item*.png")
         FileList2 = DirInfo2.GetFiles("item*.png")
+        ' The listing order differs between systems, so both lists are sorted by name.
+        Array.Sort(FileList1, Function(x, y) StringComparer.OrdinalIgnoreCase.Compare(x.Name, y.Name))
+        Array.Sort(FileList2, Function(x, y) StringComparer.OrdinalIgnoreCase.Compare(x.Name, y.Name))
 
         ' Pairs are matched by position, so entry n of folder "1" goes with entry n of folder "2".
         ' This check ensures only that both folders have the same number of files.

@@ -45,7 +45,7 @@ Public Class Memory
             m_GameBaseName = "puzzle"
             m_GameName = "memory"
             m_SelList = "memanimals"
-            m_MixId = g_Profile.m_Capital(GetMixID())
+            m_MixId = GetMixID()
         Else
             m_GameBaseName = "words"
             m_GameName = "wordmemory"
@@ -446,7 +446,36 @@ Public Class Memory
         m_SelectListBtn.Draw(e.Graphics, False)
     End Sub
     Private Sub SetupCards()
-        'PENDING: written by the mix owner
+        ' An even number of cards from the level, as the sibling games choose their counts.
+        Select Case g_Profile.m_Level(GetMixID())
+            Case 0 : m_NumCards = 8
+            Case 1 : m_NumCards = 12
+            Case 2 : m_NumCards = 16
+            Case Else
+                Dim aNumbers() As Integer = {8, 12, 16}
+                m_NumCards = aNumbers(m_Rnd.Next(0, aNumbers.Length))
+        End Select
+
+        ' The cards fill the client between the side, top and low bands, four to a row.
+        m_CardAreaRect = New Rectangle(m_ISideWidth, m_ITopHeight, ClientRectangle.Width - m_ISideWidth * 2, ClientRectangle.Height - m_ITopHeight - m_ILowHeight)
+        Dim aCols As Integer = 4
+        Dim aRows As Integer = m_NumCards / aCols
+        Dim aCellW As Single = m_CardAreaRect.Width / aCols
+        Dim aCellH As Single = m_CardAreaRect.Height / aRows
+
+        ' Front and back share one size, fitted to a cell less a small gap; Paint centres them on
+        ' each card.
+        Dim aGap As Single = Math.Min(aCellW, aCellH) * 0.06
+        m_CardFront.FitToRect(New RectangleF(0, 0, aCellW - aGap, aCellH - aGap))
+        m_CardBack.SetRect(m_CardFront.m_Rect)
+
+        ' One RectangleF per cell, row by row; NewGame centres a card picture in each.
+        m_CardPos.Clear()
+        For aRow As Integer = 0 To aRows - 1
+            For aCol As Integer = 0 To aCols - 1
+                m_CardPos.Add(New RectangleF(m_CardAreaRect.X + aCol * aCellW, m_CardAreaRect.Y + aRow * aCellH, aCellW, aCellH))
+            Next
+        Next
     End Sub
 
 End Class

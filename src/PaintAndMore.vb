@@ -360,6 +360,7 @@ Public Class PaintAndMore : Inherits GameBaseForm
                 If (PaintAndMoreLoad.ShowDialog(Me) = DialogResult.OK) Then
                     Me.Cursor = Cursors.WaitCursor
                     LoadScene(PaintAndMoreLoad.m_PaintFile)
+                    SetImageIndex(m_ImageIndex)
                     Me.Cursor = Cursors.Default
                     Refresh()
                 End If
@@ -369,7 +370,6 @@ Public Class PaintAndMore : Inherits GameBaseForm
                 If (m_LastType = DrawType.ANIMATION) Then
                     'Remove last added animation
                     If (m_Animations.Count > 0) Then m_Animations.RemoveAt(m_Animations.Count - 1)
-                    Return
                 Else
                     If (m_UndoImages.Count > 0) Then
                         m_DrawImage(m_ImageIndex).Dispose()
@@ -653,6 +653,7 @@ Public Class PaintAndMore : Inherits GameBaseForm
                     s.PlaySound()
                     m_Animations.Add(s)
             End Select
+            m_LastType = m_DrawType
         End If
         For Each cls In m_MainButtons
             If (cls.IsUnder(e.X, e.Y, False)) Then
@@ -924,6 +925,7 @@ Public Class PaintAndMore : Inherits GameBaseForm
             AddHandler PrintDocument1.PrintPage, AddressOf p.m_PrintDocument_PrintPage
             AddHandler PrintDocument1.QueryPageSettings, AddressOf p.m_PrintDocument_QueryPageSettings
             If (PrintDialog1.ShowDialog(Me) = DialogResult.OK) Then
+                PrintDocument1.PrinterSettings.PrinterName = PrintDialog1.PrinterSettings.PrinterName
                 PrintDocument1.Print()
                 MsgBox("OK", MsgBoxStyle.Information, g_Title)
             End If
@@ -1095,7 +1097,26 @@ Public Class PaintAndMore : Inherits GameBaseForm
     End Sub
 
     Private Sub Paint_Load(ByVal sender As Object, ByVal e As System.EventArgs)
-        'PENDING: written by the mix owner
+        Dim i As Integer, bar As Integer, side As Integer
+        AddHandler m_PlayTimer.Tick, AddressOf PlayTimer_Tick
+        AddHandler m_RainBowTimer.Tick, AddressOf RainBowTimer_Tick
+        m_RainBowTimer.Interval = 400
+        For i = 0 To NUM_FRAMES - 1
+            m_SndFiles(i) = New MMedia
+        Next
+        LoadGfx()
+        ' The area is what the button columns (196 and 220 wide) and the top and bottom bands
+        ' (113 high) leave, less the frame bars SetupForm puts around it.
+        bar = 19 * g_HPerc
+        side = m_Frames(0).m_Rect.Width
+        m_DrawArea = New Rectangle(196 * g_WPerc + side, 113 * g_HPerc + bar, _
+                                   Me.ClientRectangle.Width - (196 + 220) * g_WPerc - (2 * side), Me.ClientRectangle.Height - 2 * ((113 * g_HPerc) + bar))
+        SetupForm()
+        SetImageIndex(0)
+        ' Applies the size and colour whose buttons start highlighted.
+        SizeButtonClick(m_DrawSize)
+        ColorButtonClick(m_SelColorId)
+        AnimTimer.Start()
     End Sub
 
 End Class

@@ -54,12 +54,12 @@ Public Class PaintAndMoreLoad
 
     End Sub
     Private Sub DeleteImages(ByVal aPAMName As String)
-        Dim lName As String = aPAMName.Substring(0, aPAMName.Length - 5)
+        Dim lName As String = aPAMName.Substring(0, aPAMName.Length - 4)
         Dim lPNGName As String
         ' Tries numbers 1 to 5. Missing images are skipped, and a failed delete does not stop the
         ' others.
         For i As Integer = 1 To 5
-            lPNGName = lName & i.ToString & ".png"
+            lPNGName = lName & "-" & i.ToString & ".png"
             Try
                 If IO.File.Exists(lPNGName) Then
                     IO.File.Delete(lPNGName)

@@ -212,7 +212,19 @@ Partial Public Class Scratch
 
 
     Private Sub SetupScratchAreas()
-        'PENDING: written by the mix owner
+        m_AreasList.Clear()
+        ' Square cells of about 50 px on a 900 px high screen cover the picture in screen
+        ' coordinates; 800x600 gives 16x12 cells. The last row and column are clipped.
+        Dim aSize As Integer = Math.Max(1, CInt(50 * g_HPerc))
+        Dim aBounds As New Rectangle(CInt(m_Image.m_Rect.X), CInt(m_Image.m_Rect.Y), Math.Min(CInt(m_Image.m_Rect.Width), m_ScratchBitmap.Width), Math.Min(CInt(m_Image.m_Rect.Height), m_ScratchBitmap.Height))
+        For aY As Integer = aBounds.Top To aBounds.Bottom - 1 Step aSize
+            For aX As Integer = aBounds.Left To aBounds.Right - 1 Step aSize
+                Dim aArea As New ScratchArea
+                aArea.m_Rect = Rectangle.Intersect(New Rectangle(aX, aY, aSize, aSize), aBounds)
+                aArea.m_Done = False
+                m_AreasList.Add(aArea)
+            Next
+        Next
     End Sub
 
 End Class

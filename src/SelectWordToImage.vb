@@ -83,6 +83,7 @@ Public Class SelectWordToImage
 
 
         m_Image.LoadSpeech(g_SpeechPath & m_WordData.speech)
+        m_Image.LoadSound(AppPath() & "sfx\images\" & m_WordData.sfx)
         m_Image.CenterRectX(Me.ClientRectangle)
         m_Image.SetPos(m_Image.m_Rect.X, Me.ClientRectangle.Height * 0.12)
         m_Image.m_Text = m_WordData.word

@@ -181,6 +181,7 @@ Public Class TreePuzzle
 
         m_Image.CleanUp()
         m_ShowTimer.Tag = 0
+        m_GrabID = -1
 
         CleanUpSpriteColl(m_PuzzleImages)
         CleanUpSpriteColl(m_Letters)
@@ -558,7 +559,34 @@ Public Class TreePuzzle
     End Sub
 
     Private Sub SetupForm()
-        'PENDING: written by the mix owner
+        ' The sky is cleared in Paint, so the main frame is not used.
+        SetupCommonInterface(Me, False)
+        ToogleCommonButtons(g_Profile.m_GameStopBtn(GetMixID()) <> 0, g_Profile.m_NextBtn(GetMixID()) <> 0, False, False)
+        ToogleCommonExtras(g_Profile.m_Star(GetMixID()) <> 0, g_Profile.m_Mascot(GetMixID()) <> 0)
+
+        Dim w As Integer = Me.ClientRectangle.Width
+        Dim h As Integer = Me.ClientRectangle.Height
+
+        ' The drop grid sits left of the holding area, which starts at 55% of the width and takes
+        ' about 1.05 times its height; 1600x900 gives 608x450 at (160,108).
+        m_ImagePosRect = New Drawing.Rectangle(CInt(w * 0.1), CInt(h * 0.12), CInt(w * 0.38), CInt(h * 0.5))
+
+        m_Clouds.SetWidth(w)
+        m_Clouds.SetPos(0, 0)
+        m_Grass.SetWidth(w)
+        m_Grass.SetPos(0, CInt(h - m_Grass.m_Rect.Height))
+        m_Tree.SetHeight(CInt(h * 0.85))
+        m_Tree.SetPos(0, CInt(h - m_Tree.m_Rect.Height))
+
+        ' The rabbits wait hidden at the foot of the tree until StartRndRabbit shows one.
+        For Each aRabbit As SpriteClass In New SpriteClass() {m_RabbitEar, m_RabbitClap, m_RabbitToe}
+            aRabbit.SetHeight(CInt(h * 0.3))
+            aRabbit.SetPos(CInt(m_Tree.m_Rect.Right - aRabbit.m_Rect.Width * 0.3), CInt(h - aRabbit.m_Rect.Height - h * 0.03))
+            aRabbit.m_bVisible = False
+        Next
+
+        m_RabbitTimer.Interval = 100
+        m_ShowTimer.Interval = 500
     End Sub
 
 End Class

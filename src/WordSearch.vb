@@ -101,7 +101,7 @@ Public Class WordSearch
 		m_Cross.Load(CrossCommon.gCrossFiles(m_CrossIndex))
 		' The index starts at 1 and wraps back to 1, so entry 0 of gCrossFiles is never loaded.
 		m_CrossIndex += 1
-		If m_CrossIndex >= CrossCommon.gCrossFiles.Count Then m_CrossIndex = 1
+		If m_CrossIndex > CrossCommon.gCrossFiles.Count Then m_CrossIndex = 1
 
 		Dim blankCount As Long = 0
 		Dim letterCount As Long = 0

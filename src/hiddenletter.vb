@@ -546,7 +546,19 @@ Public Class HiddenLetter
         NewGameTimer.Start()
     End Sub
     Private Sub SetupDefaultPositions()
-        'PENDING: written by the mix owner
+        ' Hiding spots on a 1600x900 layout, scaled to the form: clear of Stop/Next, the mascot
+        ' and the word band at the bottom.
+        Dim aSpots(,) As Integer = {{560, 130}, {830, 110}, {1100, 140}, {640, 350}, {920, 330}, {1200, 360}, {560, 560}, {860, 570}, {1140, 545}}
+
+        m_ItemPos.Clear()
+        For i As Integer = 0 To aSpots.GetUpperBound(0)
+            m_ItemPos.Add(New Rectangle(CInt(aSpots(i, 0) * g_WPerc), CInt(aSpots(i, 1) * g_HPerc), CInt(190 * g_WPerc), CInt(160 * g_HPerc)))
+        Next
+
+        ' The tree's own spot is on its trunk; Paint tells it from the others by its Y.
+        Dim aTree As RectangleF = m_TreeImage.m_Rect
+        m_TreePos = New Rectangle(CInt(aTree.X + aTree.Width * 0.35), CInt(aTree.Y + aTree.Height * 0.5), CInt(aTree.Width * 0.3), CInt(aTree.Height * 0.18))
+        m_ItemPos.Add(m_TreePos)
     End Sub
 
 End Class

@@ -1,0 +1,162 @@
+''' <summary>
+''' The drawing program, id 15, opened as StartGame opens it: each tool driven through its buttons,
+''' the dialogs answered from a timer that ticks inside their modal loop.
+''' </summary>
+Public Class PaintTests
+
+    Private Function Area(ByVal aForm As Form) As Rectangle
+        Return Field(aForm, "m_DrawArea")
+    End Function
+
+    Private Function Frame(ByVal aForm As Form, ByVal aIndex As Integer) As Bitmap
+        Return CType(Field(aForm, "m_DrawImage"), Bitmap())(aIndex)
+    End Function
+
+    Private Sub Hit(ByVal aForm As Form, ByVal aList As String, ByVal aIndex As Integer)
+        Dim r As RectangleF = CType(Field(aForm, aList), List(Of SpriteClass))(aIndex).m_Rect
+        Click(aForm, r.X + r.Width / 2, r.Y + r.Height / 2)
+    End Sub
+
+    ''' <summary>A brush stroke between two points of the drawing area, in area coordinates.</summary>
+    Private Sub Stroke(ByVal aForm As Form, ByVal aX1 As Integer, ByVal aY1 As Integer, ByVal aX2 As Integer, ByVal aY2 As Integer)
+        Dim a As Rectangle = Area(aForm)
+        Mouse(aForm, "MouseDown", a.X + aX1, a.Y + aY1)
+        Mouse(aForm, "MouseMove", a.X + aX2, a.Y + aY2)
+        Mouse(aForm, "MouseUp", a.X + aX2, a.Y + aY2)
+    End Sub
+
+    ''' <summary>Runs aAct on the next modal dialog that opens (a nested one included), then ends it with aResult.</summary>
+    Private Sub Answer(ByVal aAct As Action(Of Form), Optional ByVal aResult As DialogResult = DialogResult.None)
+        Dim lOld As New List(Of Form)
+        For Each lF As Form In Application.OpenForms
+            If lF.Modal Then lOld.Add(lF)
+        Next
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each lF As Form In Application.OpenForms
+                                   If lF.Modal AndAlso lF.Visible AndAlso Not lOld.Contains(lF) Then t.Stop() : aAct(lF) : lF.DialogResult = aResult : Return
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
+
+    Private Sub SaveAs(ByVal aForm As Form, ByVal aName As String)
+        Answer(Sub(d) CType(d, PaintAndMoreText).TextInput.Text = aName, DialogResult.OK)
+        Hit(aForm, "m_FunctionButtons", 0)
+    End Sub
+
+    Private Function Scenes() As String
+        Return g_DataPath.Replace("\", "/") & "paintandmore/" & g_Lang & "/"
+    End Function
+
+    Private Function White(ByVal aBmp As Bitmap, ByVal aX As Integer, ByVal aY As Integer) As Boolean
+        Return aBmp.GetPixel(aX, aY).ToArgb() = Color.White.ToArgb()
+    End Function
+
+    Private Sub Done(ByVal aForm As Form)
+        aForm.Close() : aForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub StrokeDrawsIntoTheShownFrame()
+        Dim f = Open(New PaintAndMore)
+        Stroke(f, 100, 100, 300, 100)
+        Assert.False(White(Frame(f, 0), 200, 100))
+        Assert.True(White(Frame(f, 0), 200, 200))
+        Assert.Null(Frame(f, 1))
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub FillRecoloursTheEnclosedAreaAndStopsAtALine()
+        Dim f = Open(New PaintAndMore)
+        Dim h As Integer = Area(f).Height
+        Stroke(f, 300, 1, 300, h - 2)
+        Hit(f, "m_MainButtons", 1) : Hit(f, "m_ColorButtons", 2)
+        Dim lRed As Integer = CType(Field(f, "m_ColorButtons"), List(Of SpriteClass))(2).GetPixelColor(20, 20).ToArgb()
+        Click(f, Area(f).X + 100, Area(f).Y + 300)
+        Dim b As Bitmap = Frame(f, 0)
+        For Each p As Point In {New Point(0, 0), New Point(100, 300), New Point(280, h - 1)}
+            Assert.Equal(lRed, b.GetPixel(p.X, p.Y).ToArgb())
+        Next
+        Assert.Equal(Color.Black.ToArgb(), b.GetPixel(300, h \ 2).ToArgb())
+        Assert.True(White(b, 320, h \ 2) And White(b, b.Width - 1, 0))
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub UndoTakesBackAnAnimationThenAStroke()
+        Dim f = Open(New PaintAndMore)
+        Answer(Sub(d)
+                   Dim r As RectangleF = CType(Field(d, "m_Anims"), List(Of SpriteClass))(0).m_Rect
+                   Mouse(d, "MouseClick", r.X + r.Width / 2, r.Y + r.Height / 2)
+               End Sub)
+        Hit(f, "m_MainButtons", 4)
+        Click(f, Area(f).X + 500, Area(f).Y + 300)
+        Dim lAnims As List(Of SpriteClass) = Field(f, "m_Animations")
+        Assert.Equal(1, lAnims.Count)
+        Hit(f, "m_FunctionButtons", 2)
+        Assert.Equal(0, lAnims.Count)
+        Hit(f, "m_MainButtons", 0)
+        Stroke(f, 100, 100, 300, 100)
+        Hit(f, "m_FunctionButtons", 2)
+        Assert.True(White(Frame(f, 0), 200, 100))
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub ClearEmptiesTheFrame()
+        Dim f = Open(New PaintAndMore)
+        Stroke(f, 100, 100, 300, 100)
+        Hit(f, "m_FunctionButtons", 3)
+        Assert.True(White(Frame(f, 0), 200, 100))
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub SavedSceneLoadsBackWithItsFramesAndSound()
+        Dim f = Open(New PaintAndMore)
+        For Each lOld As String In Directory.GetFiles(Scenes(), "PaintTrip*") : File.Delete(lOld) : Next
+        Stroke(f, 100, 100, 300, 100)
+        Answer(Sub(d) CType(d, PaintAndMoreSounds).SoundList.SelectedIndex = 0, DialogResult.OK)
+        Hit(f, "m_FunctionButtons", 5)
+        Hit(f, "m_FrameButtons", 1)
+        Stroke(f, 100, 400, 300, 400)
+        SaveAs(f, "PaintTrip")
+        Dim lSound As String = Path.GetFileName(Directory.GetFiles(Scenes() & "audio")(0))
+        Done(f)
+        f = Open(New PaintAndMore)
+        Answer(Sub(d)
+                   Dim lList As ListBox = CType(d, PaintAndMoreLoad).FileList
+                   lList.SelectedIndex = lList.Items.IndexOf("PaintTrip")
+               End Sub, DialogResult.OK)
+        Hit(f, "m_FunctionButtons", 1)
+        Assert.False(White(Frame(f, 0), 200, 100) Or White(Frame(f, 1), 200, 400))
+        Assert.True(White(Frame(f, 0), 200, 400) And White(Frame(f, 1), 200, 100))
+        Assert.Equal(lSound, Path.GetFileName(CType(Field(f, "m_SndFiles"), MMedia())(0).m_Path))
+        ' The next stroke goes to the frame shown (the first), not to the last one loaded.
+        Stroke(f, 100, 250, 300, 250)
+        Assert.False(White(Frame(f, 0), 200, 250))
+        Assert.True(White(Frame(f, 1), 200, 250))
+        Done(f)
+        For Each lOld As String In Directory.GetFiles(Scenes(), "PaintTrip*") : File.Delete(lOld) : Next
+    End Sub
+
+    <Fact>
+    Public Sub DeleteRemovesTheSceneAndItsPictures()
+        Dim f = Open(New PaintAndMore)
+        Hit(f, "m_FrameButtons", 1)
+        SaveAs(f, "PaintGone")
+        Assert.Equal(3, Directory.GetFiles(Scenes(), "PaintGone*").Length)
+        Answer(Sub(d)
+                   Dim lList As ListBox = CType(d, PaintAndMoreLoad).FileList
+                   lList.SelectedIndex = lList.Items.IndexOf("PaintGone")
+                   Answer(Sub(m) m.Refresh(), DialogResult.Yes)
+                   Invoke(d, "DelPic_Click", d, EventArgs.Empty)
+               End Sub, DialogResult.Cancel)
+        Hit(f, "m_FunctionButtons", 1)
+        Assert.Empty(Directory.GetFiles(Scenes(), "PaintGone*"))
+        Done(f)
+    End Sub
+
+End Class
