@@ -209,7 +209,7 @@ Public Class NumberRacing
                     m_Speed = SetSpeed()
                     For i = 0 To m_Cars.Count - 1
                         m_Cars(i).m_XMov = 0
-                        m_Numbers(x).m_bVisible = False
+                        m_Numbers(i).m_bVisible = False
                     Next
 
                     m_Cars(x).SetFrame(1, True)
