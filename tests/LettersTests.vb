@@ -6,8 +6,11 @@ Imports System.Linq
 ''' </summary>
 Public Class LettersTests
 
+    Private m_Level As Integer
+
     Private Function Play(ByVal aGame As GameBaseForm) As GameBaseForm
         Init()
+        m_Level = g_Profile.m_Level(4)
         g_Profile.m_Level(4) = 0
         Return Open(aGame)
     End Function
@@ -32,6 +35,7 @@ Public Class LettersTests
     Private Sub Done(ByVal aForm As Form)
         aForm.Close()
         aForm.Dispose()
+        g_Profile.m_Level(4) = m_Level
     End Sub
 
     <Fact>
@@ -93,12 +97,12 @@ Public Class LettersTests
         Dim lCells As Collection = Field(f, "m_DropPos")
         Dim lFirst As SpriteClass = lPieces(1)
         ClickOn(f, lFirst.m_Rect)
-        ClickOn(f, lCells(2))
+        ClickOn(f, CType(lCells(2), Rectangle))
         Assert.True(f.m_WrongSnd.IsPlaying())
         Assert.True(lFirst.m_bActive)
         For Each lPiece As SpriteClass In lPieces
             ClickOn(f, lPiece.m_Rect)
-            ClickOn(f, lCells(lPiece.m_ID))
+            ClickOn(f, CType(lCells(lPiece.m_ID), Rectangle))
             Assert.False(lPiece.m_bActive)
         Next
         Assert.True(Won(f, 10000))
