@@ -4,11 +4,6 @@
 ''' </summary>
 Public Class NumbersTests
 
-    ''' <summary>Clicks the middle of a sprite.</summary>
-    Private Sub Hit(ByVal aForm As Form, ByVal aSprite As Object)
-        Click(aForm, aSprite.m_Rect.X + aSprite.m_Rect.Width / 2, aSprite.m_Rect.Y + aSprite.m_Rect.Height / 2)
-    End Sub
-
     Private Function Num(ByVal aForm As Form, ByVal aNumber As Integer) As Object
         Return Field(aForm, "m_InterfaceNumbers")(aNumber - 1)
     End Function
@@ -22,10 +17,6 @@ Public Class NumbersTests
         Pump(aMs, Function() Field(aForm, "m_StarIndex") = 1)
         Return Field(aForm, "m_StarIndex") = 1
     End Function
-
-    Private Sub Done(ByVal aForm As Form)
-        aForm.Close() : aForm.Dispose()
-    End Sub
 
     <Fact>
     Public Sub TypeANumberLaysOutTheCountThenAStar()

@@ -6,14 +6,6 @@ Imports System.Linq
 ''' </summary>
 Public Class PuzzleTests
 
-    Private Sub Hit(ByVal aForm As Form, ByVal aSprite As Object)
-        Click(aForm, aSprite.m_Rect.X + aSprite.m_Rect.Width / 2, aSprite.m_Rect.Y + aSprite.m_Rect.Height / 2)
-    End Sub
-
-    Private Sub Done(ByVal aForm As Form)
-        aForm.Close() : aForm.Dispose()
-    End Sub
-
     ''' <summary>Empty item files under aDir\&lt;sub&gt;, made last name first.</summary>
     Private Function Items(ByVal aDir As String, ParamArray aSubs() As String) As String()
         If Directory.Exists(aDir) Then Directory.Delete(aDir, True)

@@ -74,4 +74,15 @@ Public Module Support
         Pump(50)
     End Sub
 
+    ''' <summary>A click in the middle of a sprite (a SpriteClass, or anything with its m_Rect).</summary>
+    Public Sub Hit(ByVal aForm As Form, ByVal aSprite As Object)
+        Click(aForm, aSprite.m_Rect.X + aSprite.m_Rect.Width / 2, aSprite.m_Rect.Y + aSprite.m_Rect.Height / 2)
+    End Sub
+
+    ''' <summary>Closes and disposes a form at the end of a test, as StartGame disposes a game.</summary>
+    Public Sub Done(ByVal aForm As Form)
+        aForm.Close()
+        aForm.Dispose()
+    End Sub
+
 End Module

@@ -4,19 +4,10 @@
 ''' </summary>
 Public Class TeddyTests
 
-    ''' <summary>Clicks the middle of a sprite.</summary>
-    Private Sub Hit(ByVal aForm As Form, ByVal aSprite As Object)
-        Click(aForm, aSprite.m_Rect.X + aSprite.m_Rect.Width / 2, aSprite.m_Rect.Y + aSprite.m_Rect.Height / 2)
-    End Sub
-
     ''' <summary>Carries the grabbed sprite to (aX, aY) and clicks there.</summary>
     Private Sub DropAt(ByVal aForm As Form, ByVal aX As Single, ByVal aY As Single)
         Mouse(aForm, "MouseMove", aX, aY)
         Click(aForm, aX, aY)
-    End Sub
-
-    Private Sub Done(ByVal aForm As Form)
-        aForm.Close() : aForm.Dispose()
     End Sub
 
     <Fact>

@@ -16,11 +16,6 @@ Public Class WordsTests
         Click(aForm, aSprite.m_TextRect.X + aSprite.m_TextRect.Width / 2, aSprite.m_TextRect.Y + aSprite.m_TextRect.Height / 2)
     End Sub
 
-    Private Sub Done(ByVal aForm As Form)
-        aForm.Close()
-        aForm.Dispose()
-    End Sub
-
     <Fact>
     Public Sub SelectWordToImageTakesTheNamingWord()
         Dim f As Form = Open(New SelectWordToImage)
