@@ -5,6 +5,8 @@ set -eu
 cd "$(dirname "$0")"
 dotnet build src/earlyyearsmix.vbproj
 bash print.sh || echo "no printer: printing will fail"
+# the drawing program's Record starts C:\Windows\System32\SoundRecorder.exe, which Mono looks for here
+install -D src/bin/Debug/net48/soundrecorder /Windows/System32/SoundRecorder.exe
 if [ -z "${DISPLAY:-}" ]; then
     Xvfb :99 -screen 0 1600x900x24 >/dev/null 2>&1 &
     export DISPLAY=:99

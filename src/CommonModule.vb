@@ -39,6 +39,16 @@ Module CommonModule
 
     End Function
 
+    Public Sub MirrorImage(ByVal anImage As Image)
+
+        ' Mirrors left to right. Mono's graphics library leaves a bitmap that was drawn into
+        ' unchanged by RotateNoneFlipX alone, but applies a half turn followed by an upside-down
+        ' flip, which gives the same mirror image.
+        anImage.RotateFlip(RotateFlipType.Rotate180FlipNone)
+        anImage.RotateFlip(RotateFlipType.RotateNoneFlipY)
+
+    End Sub
+
     Public Sub CleanUpSpriteList(ByRef aSpriteList As List(Of SpriteClass))
 
         Dim SpriteItem As SpriteClass

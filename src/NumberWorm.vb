@@ -60,7 +60,7 @@ Inherits GameBaseForm
                 ' left/right pairs in SetupPartPositions.
                 If i <= 3 Then
                     If j Mod 2 > 0 Then
-                        tempSprite.GetImage(0).RotateFlip(RotateFlipType.RotateNoneFlipX)
+                        MirrorImage(tempSprite.GetImage(0))
                     End If
                 End If
                 ' Legs get three extra frames, which are cycled during the walk.
@@ -187,6 +187,7 @@ Inherits GameBaseForm
         m_Worm.CenterRectX(Me.ClientRectangle)
         m_Worm.m_XMov = 100
         m_IsNumber = True
+        m_FindIndex = 0
 
         For i As Integer = 0 To m_AllParts.Count - 1
             Dim partList As List(Of SpriteClass) = m_AllParts.Item(i)

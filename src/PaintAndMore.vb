@@ -394,7 +394,7 @@ Public Class PaintAndMore : Inherits GameBaseForm
             Case FunctionType.RECORD
                 Dim p As New Process
                 p.StartInfo.FileName = "C:\Windows\System32\SoundRecorder.exe"
-                p.StartInfo.WorkingDirectory = g_DataPath
+                p.StartInfo.WorkingDirectory = FilePath(g_DataPath)
                 ' Quotes are removed from the profile name so it cannot end the quoted /file
                 ' argument early.
                 p.StartInfo.Arguments = "/file """ & g_DataPath & "paintandmore\sounds\" & Replace(g_Profile.m_Name, """", "") & ".wav"""
@@ -922,6 +922,7 @@ Public Class PaintAndMore : Inherits GameBaseForm
             p.m_CenterH = True
             p.m_CenterW = True
             p.GetFormImage(Me)
+            PrintDocument1.DefaultPageSettings.Landscape = True
             AddHandler PrintDocument1.PrintPage, AddressOf p.m_PrintDocument_PrintPage
             AddHandler PrintDocument1.QueryPageSettings, AddressOf p.m_PrintDocument_QueryPageSettings
             If (PrintDialog1.ShowDialog(Me) = DialogResult.OK) Then

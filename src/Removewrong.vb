@@ -71,6 +71,7 @@ Public Class RemoveWrong
     End Sub
 
     Public Overrides Sub NewGame()
+        AnimTimer.Stop()
         m_CorrectImg = Nothing
         CleanUpSpriteList(m_Images)
         m_Background.CleanUp()

@@ -229,7 +229,7 @@ Public Class SelectLetterToImage
     Private Sub CountWithImages_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         ' Ignores clicks while the animation runs, so one correct letter cannot advance the index
         ' twice.
-        If AnimTimer.Enabled Then Exit Sub
+        If AnimTimer.Enabled Or NewGameTimer.Enabled Then Exit Sub
         If m_Image.IsUnder(e.X, e.Y, False) Then
             m_Image.PlaySpeech()
             Exit Sub

@@ -143,6 +143,9 @@ Public Class SelectWordToImage
 
         'randomet geni
         ShuffleSpriteListPos(m_WordAreas)
+        For Each s As SpriteClass In m_WordAreas
+            s.SetTextPos(s.m_Rect.X, s.m_Rect.Y)
+        Next
 
         Refresh()
 

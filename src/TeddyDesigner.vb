@@ -283,7 +283,7 @@ Public Class TeddyDesigner
                 ' first.
                 If lImg.m_ID = 0 Then
                     lImg.m_ID = 1
-                    lImg.GetImage(0).RotateFlip(RotateFlipType.RotateNoneFlipX)
+                    MirrorImage(lImg.GetImage(0))
                 Else
                     lImg.m_ID = 0
                     m_IndexList(i) += 1
@@ -313,7 +313,7 @@ Public Class TeddyDesigner
                         If lImg.m_ID = 1 Then
                             'need to mirror the images
                             For j As Integer = 0 To m_Grabbed.GetNumFrames - 1
-                                m_Grabbed.GetImage(j).RotateFlip(RotateFlipType.RotateNoneFlipX)
+                                MirrorImage(m_Grabbed.GetImage(j))
                             Next
                         End If
                         m_Grabbed.LoadSound(lImg.m_Sound)

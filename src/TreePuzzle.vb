@@ -241,7 +241,7 @@ Public Class TreePuzzle
 
         Dim riContent As New RectangleF(bm.Width / 2, 0, bm.Width / 2, bm.Height)
 
-        m_Image.LoadSpeech(li.m_Speech)
+        Dim sSpeech As String = li.m_Speech
 
         l.PlaceInRect(rlContent, 0, True)
         li.PlaceInRect(riContent, 0, True)
@@ -272,6 +272,7 @@ Public Class TreePuzzle
         ' drawn pixels into the piece bitmaps.
         l.CleanUp()
         li.CleanUp()
+        m_Image.LoadSpeech(sSpeech)
 
         bm.Dispose()
         g.Dispose()

@@ -61,7 +61,7 @@ Public Class TypeANumber : Inherits GameBaseForm
     Public Overrides Sub NewGame()
         ' Tag drives the AnimTimer steps 0 to 4. Interval 1 makes the first tick follow Start
         ' almost at once.
-        AnimTimer.Tag = 0 : AnimTimer.Interval = 1 : m_WordData = m_WordList.NextWord()
+        AnimTimer.Stop() : AnimTimer.Tag = 0 : AnimTimer.Interval = 1 : m_WordData = m_WordList.NextWord()
         CleanUpSpriteList(m_Images) : m_BigNumber.CleanUp() : Refresh()
     End Sub
     Public Sub CreateImages(ByVal aNumber As Integer)

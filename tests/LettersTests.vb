@@ -121,6 +121,16 @@ Public Class LettersTests
     End Sub
 
     <Fact>
+    Public Sub TreePuzzleLetterCardSpeaksItsPicture()
+        Dim f As GameBaseForm = Play(New TreePuzzle)
+        Invoke(f, "CreateLetterPuzzle")
+        Dim lImage As SpriteClass = Field(f, "m_Image")
+        lImage.PlaySpeech()
+        Assert.True(Field(lImage, "m_SpeechMedia").IsPlaying())
+        Done(f)
+    End Sub
+
+    <Fact>
     Public Sub FlashcardsFindsTheAskedCards()
         Dim f As GameBaseForm = Play(New FlashcardsWithLetters)
         Dim lCards As List(Of SpriteClass) = Field(f, "m_Cards")

@@ -203,4 +203,29 @@ Public Class NumbersTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub TypeANumberNextEndsTheCount()
+        Dim f = Open(New TypeANumber)
+        Hit(f, Num(f, 3))
+        Hit(f, f.m_NextBtn)
+        Assert.False(f.AnimTimer.Enabled)
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub NumberWormNextAsksTheNewWormFromItsFirstPart()
+        Dim f = Open(New NumberWorm)
+        For i As Integer = 0 To 1
+            Hit(f, Num(f, Field(f, "m_FindNumList")(i)))
+            Hit(f, Field(f, "m_PartBtnList")(Field(f, "m_FindTypeList")(i)))
+        Next
+        Hit(f, f.m_NextBtn)
+        Dim n As Integer = Field(f, "m_FindNumList")(0)
+        Dim lPart As Integer = Field(f, "m_FindTypeList")(0)
+        Hit(f, Num(f, n))
+        Hit(f, Field(f, "m_PartBtnList")(lPart))
+        Assert.Equal(n, CType(Field(f, "m_AllParts"), List(Of List(Of SpriteClass)))(lPart).FindAll(Function(s) s.m_bVisible).Count)
+        Done(f)
+    End Sub
+
 End Class

@@ -159,4 +159,20 @@ Public Class PaintTests
         Done(f)
     End Sub
 
+    <Fact>
+    Public Sub RecordWritesTheProfilesSoundAndTheProgramStaysOpen()
+        Dim f = Open(New PaintAndMore)
+        Dim lWav As String = g_DataPath.Replace("\", "/") & "paintandmore/sounds/" & g_Profile.m_Name & ".wav"
+        File.Delete(lWav)
+        Hit(f, "m_FunctionButtons", 6)
+        Pump(5000, Function() File.Exists(lWav) AndAlso New FileInfo(lWav).Length > 44)
+        Dim b() As Byte = File.ReadAllBytes(lWav)
+        Assert.Equal("RIFF", Text.Encoding.ASCII.GetString(b, 0, 4))
+        Assert.Equal("WAVEfmt ", Text.Encoding.ASCII.GetString(b, 8, 8))
+        Assert.Equal(b.Length - 8, BitConverter.ToInt32(b, 4))
+        Assert.True(f.Visible)
+        Done(f)
+        File.Delete(lWav)
+    End Sub
+
 End Class

@@ -224,4 +224,14 @@ Public Class PuzzleTests
         Done(f)
     End Sub
 
+    <Fact>
+    Public Sub RemoveWrongNextStopsTheFlyingPicture()
+        Dim f = Open(New RemoveWrong)
+        Hit(f, CType(Field(f, "m_Images"), List(Of SpriteClass)).Find(Function(s) s.m_ID = 0))
+        Hit(f, f.m_NextBtn)
+        Pump(300)
+        Assert.False(f.AnimTimer.Enabled)
+        Done(f)
+    End Sub
+
 End Class

@@ -88,4 +88,17 @@ Public Class TeddyTests
         Done(f)
     End Sub
 
+    <Fact>
+    Public Sub TeddyDesignerNextButtonFirstMirrorsThePicture()
+        Dim f = Open(New TeddyDesigner With {.m_ThemeIndex = 0})
+        Dim lImage As Bitmap = Field(f, "m_CatAllList")(1)(Field(f, "m_IndexList")(1)).GetImage(0)
+        Using g As Graphics = Graphics.FromImage(lImage)
+            g.FillRectangle(Brushes.Lime, 0, 0, lImage.Width \ 2, lImage.Height)
+        End Using
+        Assert.NotEqual(Color.Lime.ToArgb(), lImage.GetPixel(lImage.Width - 1, lImage.Height \ 2).ToArgb())
+        Hit(f, Field(f, "m_NextBtnList")(1))
+        Assert.Equal(Color.Lime.ToArgb(), lImage.GetPixel(lImage.Width - 1, lImage.Height \ 2).ToArgb())
+        Done(f)
+    End Sub
+
 End Class

@@ -32,6 +32,19 @@ Public Class WordsTests
     End Sub
 
     <Fact>
+    Public Sub SelectWordToImageShowsEachWordInItsShuffledBox()
+        Init()
+        Dim lLevel As Integer = g_Profile.m_Level(5)
+        g_Profile.m_Level(5) = 2
+        Dim f As Form = Open(New SelectWordToImage)
+        g_Profile.m_Level(5) = lLevel
+        For Each s As SpriteClass In Field(f, "m_WordAreas")
+            Assert.Equal(s.m_Rect.Location, s.m_TextRect.Location)
+        Next
+        Done(f)
+    End Sub
+
+    <Fact>
     Public Sub SelectWordToImageLoadsThePictureSound()
         Dim f As Form = Open(New SelectWordToImage)
         Assert.True(CType(Field(f, "m_Image"), SpriteClass).SoundLen() > 0)
@@ -122,6 +135,15 @@ Public Class WordsTests
         Done(f)
     End Sub
 
+    ''' <summary>Clicks the word's letters in spelling order.</summary>
+    Private Sub Spell(ByVal aForm As Form, ByVal aWord As String)
+        Dim lTiles As List(Of SpriteClass) = Field(aForm, "m_Letters")
+        For i As Integer = 0 To aWord.Length - 1
+            ClickText(aForm, lTiles.Find(Function(s) s.m_Text.ToLower() = aWord(i)))
+            Pump(2000, Function() CInt(Field(aForm, "m_LetterIndex")) > i)
+        Next
+    End Sub
+
     <Fact>
     Public Sub SelectLetterToImageSpellsTheWordInOrder()
         Dim f As Form = Open(New SelectLetterToImage)
@@ -129,12 +151,19 @@ Public Class WordsTests
         Dim lTiles As List(Of SpriteClass) = Field(f, "m_Letters")
         ClickText(f, lTiles.Find(Function(s) s.m_Text.ToLower() <> lWord(0)))
         Assert.False(Timer(f, "AnimTimer").Enabled)
-        For i As Integer = 0 To lWord.Length - 1
-            ClickText(f, lTiles.Find(Function(s) s.m_Text.ToLower() = lWord(i)))
-            Pump(2000, Function() CInt(Field(f, "m_LetterIndex")) > i)
-        Next
+        Spell(f, lWord)
         Pump(8000, Function() Stars(f) > 0)
         Assert.Equal(1, Stars(f))
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub SelectLetterToImageIgnoresAClickBeforeTheNextWord()
+        Dim f As Form = Open(New SelectLetterToImage)
+        Spell(f, CType(Field(f, "m_WordData"), WordDataClass).word.ToLower())
+        Pump(8000, Function() Timer(f, "NewGameTimer").Enabled)
+        ClickText(f, CType(Field(f, "m_Letters"), List(Of SpriteClass))(0))
+        Assert.True(Timer(f, "NewGameTimer").Enabled)
         Done(f)
     End Sub
 
