@@ -272,6 +272,7 @@ Public Class TreePuzzle
         ' drawn pixels into the piece bitmaps.
         l.CleanUp()
         li.CleanUp()
+        ' MMedia names a device by its file, so the speech that l and li closed is opened anew here.
         m_Image.LoadSpeech(sSpeech)
 
         bm.Dispose()
