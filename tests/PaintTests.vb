@@ -13,8 +13,7 @@ Public Class PaintTests
     End Function
 
     Private Sub Hit(ByVal aForm As Form, ByVal aList As String, ByVal aIndex As Integer)
-        Dim r As RectangleF = CType(Field(aForm, aList), List(Of SpriteClass))(aIndex).m_Rect
-        Click(aForm, r.X + r.Width / 2, r.Y + r.Height / 2)
+        Support.Hit(aForm, CType(Field(aForm, aList), List(Of SpriteClass))(aIndex))
     End Sub
 
     ''' <summary>A brush stroke between two points of the drawing area, in area coordinates.</summary>
@@ -52,10 +51,6 @@ Public Class PaintTests
     Private Function White(ByVal aBmp As Bitmap, ByVal aX As Integer, ByVal aY As Integer) As Boolean
         Return aBmp.GetPixel(aX, aY).ToArgb() = Color.White.ToArgb()
     End Function
-
-    Private Sub Done(ByVal aForm As Form)
-        aForm.Close() : aForm.Dispose()
-    End Sub
 
     <Fact>
     Public Sub StrokeDrawsIntoTheShownFrame()
