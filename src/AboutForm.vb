@@ -87,10 +87,12 @@ Public Class AboutForm
         Me.Close()
     End Sub
     Private Sub StopBtn_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopBtn.MouseEnter
+        StopBtn.BackgroundImage.Dispose()
         StopBtn.BackgroundImage = Image.FromFile(FilePath(AppPath() & "gfx\buttons\stop1.png"))
     End Sub
 
     Private Sub StopBtn_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopBtn.MouseLeave
+        StopBtn.BackgroundImage.Dispose()
         StopBtn.BackgroundImage = Image.FromFile(FilePath(AppPath() & "gfx\buttons\stop0.png"))
     End Sub
 End Class

@@ -13,7 +13,8 @@ Public Class GameBaseForm
     'Common graphics
     Public m_Background As New SpriteClass
     Public m_MainFrame As New SpriteClass
-    Public m_Mascot As New SpriteClass
+    ' The form plays the mascot's speech itself, so its animation does not play it again.
+    Public m_Mascot As New SpriteClass With {.m_bUseSpeech = False}
     ''' <summary>
     ''' These are fractions of the client size until Load multiplies them in place into pixels, so
     ''' Load must run only once. For example, a client height of 600 gives 600 * 0.07 = 42 px.
@@ -648,13 +649,15 @@ Public Class GameBaseForm
         AddHandler PrintDocument1.PrintPage, AddressOf pPrintCls.m_PrintDocument_PrintPage
 
         PrintDocument1.DefaultPageSettings.Landscape = True
-        If PrintDialog1.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
-            PrintDocument1.PrinterSettings.PrinterName = PrintDialog1.PrinterSettings.PrinterName
-            PrintDocument1.Print()
-        End If
-
-        'Remove printform events
-        RemoveHandler PrintDocument1.PrintPage, AddressOf pPrintCls.m_PrintDocument_PrintPage
+        Try
+            If PrintDialog1.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
+                PrintDocument1.PrinterSettings.PrinterName = PrintDialog1.PrinterSettings.PrinterName
+                PrintDocument1.Print()
+            End If
+        Finally
+            'Remove printform events
+            RemoveHandler PrintDocument1.PrintPage, AddressOf pPrintCls.m_PrintDocument_PrintPage
+        End Try
         Application.DoEvents()
         Me.Refresh()
     End Sub

@@ -91,8 +91,8 @@ Public Class MMedia
         Dim sCom As String = "Play " & m_Alias
         If m_bWait Then sCom = sCom & " wait"
 
-        ' Timer looping replays the clip every clip length. Each tick calls PlayMedia with
-        ' aPlayPaused True, which sleeps the UI thread for the whole clip.
+        ' Timer looping replays the clip every clip length. Each tick calls PlayMedia again, which
+        ' restarts the clip and the timer.
         If aLoopFlag AndAlso Not m_bHasLoopTimer Then
             m_LoopTimer = New Windows.Forms.Timer()
             AddHandler m_LoopTimer.Tick, AddressOf OnLoopTimerEvent
@@ -144,7 +144,7 @@ Public Class MMedia
 
     Public Sub OnLoopTimerEvent(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        PlayMedia(True, False)
+        PlayMedia(False, False)
     End Sub
 
     Public Function IsPlaying() As Boolean

@@ -200,10 +200,12 @@ Public Class MainMenuForm
 
     Private Sub StopBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopBtn.MouseEnter
         ' The 1 image is shown on hover and the 0 image on leave.
+        StopBtn.BackgroundImage.Dispose()
         StopBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\stop1.png"))
     End Sub
 
     Private Sub StopBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopBtn.MouseLeave
+        StopBtn.BackgroundImage.Dispose()
         StopBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\stop0.png"))
     End Sub
 
@@ -213,10 +215,12 @@ Public Class MainMenuForm
     End Sub
 
     Private Sub SettingsBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SettingsBtn.MouseEnter
+        SettingsBtn.BackgroundImage.Dispose()
         SettingsBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\settings1.png"))
     End Sub
 
     Private Sub SettingsBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SettingsBtn.MouseLeave
+        SettingsBtn.BackgroundImage.Dispose()
         SettingsBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\settings0.png"))
     End Sub
 
@@ -227,10 +231,12 @@ Public Class MainMenuForm
     End Sub
 
     Private Sub ProfileBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProfileBtn.MouseEnter
+        ProfileBtn.BackgroundImage.Dispose()
         ProfileBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\profile1.png"))
     End Sub
 
     Private Sub ProfileBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProfileBtn.MouseLeave
+        ProfileBtn.BackgroundImage.Dispose()
         ProfileBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\profile0.png"))
     End Sub
 
@@ -255,10 +261,12 @@ Public Class MainMenuForm
     End Sub
 
     Private Sub MusicBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MusicBtn.MouseEnter
+        MusicBtn.BackgroundImage.Dispose()
         MusicBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\music1.png"))
     End Sub
 
     Private Sub MusicBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MusicBtn.MouseLeave
+        MusicBtn.BackgroundImage.Dispose()
         MusicBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\music0.png"))
     End Sub
 #End Region

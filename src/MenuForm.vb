@@ -123,6 +123,7 @@ Public Class MenuForm
 
         m_Background.CleanUp()
         m_StopBtn.CleanUp()
+        m_Locked.CleanUp()
 
         CleanUpSpriteList(m_GameIconList)
         CleanUpSpriteList(m_TitleLetters)

@@ -213,9 +213,9 @@ Public Class OptionsForm
         DevLabel.Top = ProductLabel.Top
         VersionLabel.Left = ClientRectangle.Width - VersionLabel.Width - 5
         VersionLabel.Top = ProductLabel.Top
+        InfoLabel.Font = New Drawing.Font(g_DefFont, 24 * g_WPerc, FontStyle.Regular)
         InfoLabel.Top = StopBtn.Top + StopBtn.Height * 0.5 - InfoLabel.Height * 0.5
         InfoLabel.Left = ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
-        InfoLabel.Font = New Drawing.Font(g_DefFont, 24 * g_WPerc, FontStyle.Regular)
     End Sub
 
     Private Sub ProfileToInterface()
@@ -291,12 +291,14 @@ Public Class OptionsForm
     End Sub
 
     Private Sub StopBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopBtn.MouseEnter
+        StopBtn.BackgroundImage.Dispose()
         StopBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\gamestop1.png"))
         InfoLabel.Text = GetLangString(21)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
     End Sub
 
     Private Sub StopBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopBtn.MouseLeave
+        StopBtn.BackgroundImage.Dispose()
         StopBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\gamestop0.png"))
 
     End Sub
@@ -321,6 +323,7 @@ Public Class OptionsForm
     End Sub
 
     Private Sub LockBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LockBtn.MouseEnter
+        LockBtn.BackgroundImage.Dispose()
         LockBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\lock1.png"))
         InfoLabel.Text = GetLangString(22)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
@@ -328,6 +331,7 @@ Public Class OptionsForm
     End Sub
 
     Private Sub LockBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LockBtn.MouseLeave
+        LockBtn.BackgroundImage.Dispose()
         LockBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\lock0.png"))
 
     End Sub
@@ -342,6 +346,7 @@ Public Class OptionsForm
     End Sub
 
     Private Sub ManualBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManualBtn.MouseEnter
+        ManualBtn.BackgroundImage.Dispose()
         ManualBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\manual1.png"))
         InfoLabel.Text = GetLangString(23)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
@@ -349,6 +354,7 @@ Public Class OptionsForm
     End Sub
 
     Private Sub ManualBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManualBtn.MouseLeave
+        ManualBtn.BackgroundImage.Dispose()
         ManualBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\manual0.png"))
 
     End Sub
@@ -362,12 +368,14 @@ Public Class OptionsForm
     End Sub
 
     Private Sub GuideBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GuideBtn.MouseEnter
+        GuideBtn.BackgroundImage.Dispose()
         GuideBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\guide1.png"))
         InfoLabel.Text = GetLangString(24)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
     End Sub
 
     Private Sub GuideBtn_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GuideBtn.MouseLeave
+        GuideBtn.BackgroundImage.Dispose()
         GuideBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\guide0.png"))
 
     End Sub

@@ -40,6 +40,8 @@ Public Class PrintFormClass
         ' used any further.
         ScreenGraphics.ReleaseHdc(hdcSrc)
         CreateGraphics.ReleaseHdc(hdcDest)
+        ScreenGraphics.Dispose()
+        CreateGraphics.Dispose()
         ' PrintPage draws m_PrintBitmap, so GetFormImage must run before printing starts.
         m_PrintBitmap = CreateImage
         GetFormImage = CreateImage

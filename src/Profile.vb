@@ -83,6 +83,7 @@ Public Class Profile
             sr.Close()
             sr.Dispose()
         Catch ex
+            If sr IsNot Nothing Then sr.Close()
 
             ' Any read or number error resets every field, including the name back to g_Title.
             SetDefault()

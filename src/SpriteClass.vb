@@ -254,6 +254,8 @@ Public Class SpriteClass
             End If
         Next
         m_ImageColl.Clear()
+        ' Frames added later start again at the first.
+        m_FrameIndex = 0
 
     End Sub
 
@@ -750,11 +752,12 @@ Public Class SpriteClass
         '(#244)
         If (m_Angle <> 0) Then
 
+            ' The point is turned back about the rotation centre, onto the unrotated m_Rect.
             Dim aAngleMatrix As New Matrix
-            aAngleMatrix.Rotate(m_Angle)
-            aAngleMatrix.Translate(aRect.X, aRect.Y, MatrixOrder.Append)
-            aRect.X -= aAngleMatrix.OffsetX
-            aRect.Y -= aAngleMatrix.OffsetY
+            aAngleMatrix.RotateAt(-m_Angle, New PointF(m_AngleMatrix.OffsetX, m_AngleMatrix.OffsetY))
+            Dim aPoints() As Point = {aRect.Location}
+            aAngleMatrix.TransformPoints(aPoints)
+            aRect.Location = aPoints(0)
 
         End If
 
@@ -925,8 +928,8 @@ Public Class SpriteClass
     Public Sub SetTextAlignment(ByVal anHAlign As StringAlignment, ByVal anVAlign As StringAlignment)
 
         m_StringFormat = Me.GetTextStringFormat()
-        m_StringFormat.Alignment = anVAlign
-        m_StringFormat.LineAlignment = anHAlign
+        m_StringFormat.Alignment = anHAlign
+        m_StringFormat.LineAlignment = anVAlign
 
     End Sub
 
@@ -966,7 +969,7 @@ Public Class SpriteClass
         'Create background
         If m_bUseBgColor Then
             If Not m_BgBrush Is Nothing Then
-                aGraphics.FillRectangle(m_BgBrush, m_Rect)
+                aGraphics.FillRectangle(m_BgBrush, aRect)
             End If
         End If
 
@@ -1222,7 +1225,7 @@ Public Class SpriteClass
 
         'Start playing sound (#603)
         If ((m_FrameIndex = 2) And (m_Speech <> "") And m_bUseSpeech) Then
-            Me.PlaySound()
+            Me.PlaySpeech()
         End If
 
     End Sub
@@ -1254,6 +1257,8 @@ Public Class SpriteClass
 
     Public Sub SetFrameTime(ByVal aFrameTime As Long)
 
+        ' Kept as the frame time too, since each tick sets the interval from it again.
+        m_FrameTime = aFrameTime
         If aFrameTime > 0 Then
             m_Timer.Interval = aFrameTime
         Else

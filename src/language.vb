@@ -43,7 +43,12 @@ Module Language
         End If
         ' Must run before the GetLangString calls below, or their messages would read "STRING
         ' MISSING".
-        LoadLangData()
+        Try
+            LoadLangData()
+        Catch ex As Exception
+            MsgBox("Language: " & g_Lang & " not found. Aborting.", MsgBoxStyle.Critical, "Critical Error")
+            Return False
+        End Try
         ' "USER" gives Documents\<title>\ and "FOLDER" gives the install data folder. Any
         ' other value is taken as a base folder with the title appended, e.g. "D:\Games" gives
         ' "D:\Games\<title>\".

@@ -123,4 +123,88 @@ Public Class SharedTests
         f.Close() : f.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub LoopingClipReplaysWithoutHoldingTheForm()
+        Init()
+        Dim lClip As New MMedia
+        lClip.OpenAndPlay(AppPath() & "sfx\shared\click.wav", True)
+        Dim lLongest As Double = 0, lPlaysLate As Boolean = False
+        Dim lEnd As Date = Now.AddMilliseconds(1500)
+        While Now < lEnd
+            Dim lStart As Date = Now
+            Application.DoEvents()
+            lLongest = Math.Max(lLongest, (Now - lStart).TotalMilliseconds)
+            If Now > lEnd.AddMilliseconds(-500) AndAlso lClip.IsPlaying() Then lPlaysLate = True
+        End While
+        lClip.CloseMedia()
+        Assert.True(lLongest < 150, "the form was held for " & lLongest & " ms")
+        Assert.True(lPlaysLate)
+    End Sub
+
+    ''' <summary>A sprite of aFrames empty frames at (100, 100), 100 by 20.</summary>
+    Private Function Bar(ByVal aFrames As Integer) As SpriteClass
+        Dim s As New SpriteClass
+        For i As Integer = 1 To aFrames
+            s.AddBitmap(New Bitmap(100, 20), Nothing)
+        Next
+        s.m_Rect = New RectangleF(100, 100, 100, 20)
+        Return s
+    End Function
+
+    <Fact>
+    Public Sub TurnedSpriteIsHitAndBackedWhereItIsDrawnAndAlignsItsText()
+        Dim s As SpriteClass = Bar(1)
+        s.SetBackground(Color.Red)
+        ' A quarter turn about its centre (150, 110) stands the bar upright, from y 60 to 160.
+        s.SetAngle(90, Nothing)
+        Assert.True(s.IsUnder(150, 70))
+        Assert.False(s.IsUnder(190, 110))
+        Using lBmp As New Bitmap(300, 300), g As Graphics = Graphics.FromImage(lBmp)
+            s.Draw(g)
+            Assert.Equal(Color.Red.ToArgb(), lBmp.GetPixel(150, 70).ToArgb())
+        End Using
+        s.SetTextAlignment(StringAlignment.Near, StringAlignment.Far)
+        Dim lFormat As StringFormat = Field(s, "m_StringFormat")
+        Assert.Equal(StringAlignment.Near, lFormat.Alignment)
+        Assert.Equal(StringAlignment.Far, lFormat.LineAlignment)
+    End Sub
+
+    <Fact>
+    Public Sub AnimationKeepsANewFrameTimeAndTakesShorterSharedFrames()
+        Init()
+        Dim s As SpriteClass = Bar(3)
+        s.m_LoopAnim = True
+        s.StartAnim(100, Nothing)
+        s.SetFrameTime(400)
+        Pump(600)
+        Assert.Equal(400, DirectCast(Field(s, "m_Timer"), Timer).Interval)
+        s.StopAnim(False)
+        s.SetFrame(2)
+        s.SetExternalImages(Bar(1), True)
+        Using lBmp As New Bitmap(300, 300), g As Graphics = Graphics.FromImage(lBmp)
+            s.Draw(g)
+        End Using
+        Assert.Equal(0, s.GetFrame())
+    End Sub
+
+    <Fact>
+    Public Sub AnimationSpeaksItsSpeechAtTheThirdFrameButTheMascotsOnlyOnce()
+        Dim f = Open(New MatchImage)
+        Dim lPanda As SpriteClass = Field(f, "m_Panda")
+        Dim lSpeech As MMedia = Field(lPanda, "m_SpeechMedia")
+        lPanda.StartAnim(300, f)
+        Pump(2000, Function() lSpeech.IsPlaying())
+        Assert.True(lSpeech.IsPlaying())
+        Done(f)
+        ' The mascot's reward speech is played by the form, not by its animation.
+        Dim p As Probe = OpenProbe()
+        Dim lMascotSpeech As MMedia = Field(p.m_Mascot, "m_SpeechMedia")
+        ' The shipped mascot art has two frames: a third lets its animation reach the third frame.
+        p.m_Mascot.AddBitmap(New Bitmap(10, 10), p)
+        p.m_Mascot.StartAnim(100, p)
+        Pump(1000, Function() lMascotSpeech.IsPlaying())
+        Assert.False(lMascotSpeech.IsPlaying())
+        Done(p)
+    End Sub
+
 End Class
