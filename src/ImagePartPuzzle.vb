@@ -101,6 +101,8 @@ Public Class ImagePartPuzzle
 
     Public Overrides Sub NewGame()
         m_ShowTimer.Stop()
+        m_SelA = -1
+        m_SelB = -1
 
         Select Case g_Profile.m_Level(Me.GetMixID)
             Case 0
@@ -381,7 +383,9 @@ Public Class ImagePartPuzzle
             Rect.X += m_OffX
             Rect.Y += m_OffY
 
-            e.Graphics.DrawRectangle(New Pen(Color.White, 4), Rect)
+            Dim framePen As New Pen(Color.White, 4)
+            e.Graphics.DrawRectangle(framePen, Rect)
+            framePen.Dispose()
         End If
 
         ' The selected tile is drawn again last so that its highlight sits above the tiles next to

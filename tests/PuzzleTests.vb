@@ -167,6 +167,22 @@ Public Class PuzzleTests
         Done(f)
     End Sub
 
+    <Fact>
+    Public Sub ImagePartPuzzleNextDropsTheSelectedTile()
+        Init()
+        Dim lLevel As Integer = g_Profile.m_Level(2)
+        g_Profile.m_Level(2) = 2
+        Dim f = Open(New ImagePartPuzzle)
+        Dim lParts As List(Of SpriteClass) = Field(f, "m_PuzzleParts")
+        Hit(f, lParts.FindLast(Function(p) p.m_bActive))
+        g_Profile.m_Level(2) = 0
+        Hit(f, f.m_NextBtn)
+        g_Profile.m_Level(2) = lLevel
+        Assert.Equal(4, lParts.Count)
+        Assert.Equal(-1, Field(f, "m_SelA"))
+        Done(f)
+    End Sub
+
     ''' <summary>Turns back a wrong pair, then removes every pair, at level 0 of the mix.</summary>
     Private Sub PlayMemory(ByVal aType As Integer, ByVal aMix As Integer)
         Init()
