@@ -162,7 +162,11 @@ Public Class MatchImage : Inherits GameBaseForm
         ' This starts at -1 so the first NextImage call shows picture 0.
         m_ImgIndex = -1
 
-        Call LoadThemeFiles()
+        ' Without matching folders there is nothing to play, and the message box has said why.
+        If Not LoadThemeFiles() Then
+            Me.Close()
+            Exit Sub
+        End If
 
         norm_h = ClientRectangle.Height * 0.25
         Cx = ClientRectangle.Width
@@ -292,13 +296,13 @@ Public Class MatchImage : Inherits GameBaseForm
         i = 0
         j = m_BImages(aPosIndex).m_Rect.Y
         If aPosIndex = 0 Or aPosIndex = 2 Then
-            i = m_BImages(0).m_Rect.Right
+            i = m_BImages(aPosIndex).m_Rect.Right
         End If
         If aPosIndex = 1 Or aPosIndex = 3 Then
-            i = m_BImages(1).m_Rect.Left - m_AImages(1).m_Rect.Width
+            i = m_BImages(aPosIndex).m_Rect.Left - m_AImages(m_ImgIndex).m_Rect.Width
         End If
         ' The matched centre picture moves beside its corner picture, at the same top. Left
-        ' corners use the right edge of slot 0, and right corners sit left of slot 1.
+        ' corners sit right of their corner picture, and right corners left of it.
         m_AImages(m_ImgIndex).m_Rect.X = i
         m_AImages(m_ImgIndex).m_Rect.Y = j
     End Sub

@@ -62,6 +62,29 @@ Public Class PuzzleTests
     End Sub
 
     <Fact>
+    Public Sub MatchImageClosesOnFoldersOfUnequalCountsInItsFirstRound()
+        Dim f = Open(New MatchImage)
+        f.m_ThemePath = Path.Combine(Path.GetTempPath(), "puzzle_uneven")
+        Items(f.m_ThemePath, "a1", "a2", "b1", "b2", "c1", "c2")
+        For Each lSub As String In {"a2", "b2", "c2"}
+            File.Delete(Path.Combine(f.m_ThemePath, lSub, "item5.png"))
+        Next
+        CType(Field(f, "m_FileListA"), List(Of String)).Clear()
+        CType(Field(f, "m_FileListB"), List(Of String)).Clear()
+        Dim lTimer As New Timer With {.Interval = 300}
+        AddHandler lTimer.Tick, Sub()
+                                    For Each lBox As Form In Application.OpenForms.Cast(Of Form)().Where(Function(b) b IsNot f).ToArray()
+                                        lBox.Close()
+                                    Next
+                                End Sub
+        lTimer.Start()
+        Invoke(f, "NewGame")
+        Pump(300)
+        lTimer.Dispose()
+        Assert.True(f.IsDisposed)
+    End Sub
+
+    <Fact>
     Public Sub RemoveWrongFliesTheOddPictureOffAndRefusesAnother()
         Dim f = Open(New RemoveWrong)
         Dim lImages As List(Of SpriteClass) = Field(f, "m_Images")
