@@ -91,7 +91,7 @@ Public Class RemoveWrong
         ' Exactly one picture is the odd one; the rest share aCorrectIndex.
         m_NumCorrect = m_NumImages - 1
 
-        ' The Do Until loop below can only end if there are at least two word lists.
+        ' The Do ... Loop Until below can only end if there are at least two word lists.
         Dim aCorrectIndex As Integer = m_Rnd.Next(0, m_WordLists.Count)
 
 
@@ -122,9 +122,9 @@ Public Class RemoveWrong
                 aIndex = aCorrectIndex
                 m_NumCorrect -= 1
             Else
-                Do Until aIndex <> aCorrectIndex
+                Do
                     aIndex = m_Rnd.Next(0, m_WordLists.Count)
-                Loop
+                Loop Until aIndex <> aCorrectIndex
             End If
 
             ' Lists are shuffled on load, so NextWord gives a varied order.

@@ -99,6 +99,21 @@ Public Class PuzzleTests
     End Sub
 
     <Fact>
+    Public Sub RemoveWrongTakesTheOddPictureFromAnyOtherList()
+        Dim f = Open(New RemoveWrong)
+        Dim lLists As List(Of WordList) = Field(f, "m_WordLists")
+        Dim lListOf = Function(s As SpriteClass) lLists.FindIndex(Function(l) CType(Field(l, "m_WordDataList"), List(Of WordDataClass)).Exists(Function(w) g_SpeechPath & w.word & ".wav" = s.m_Speech))
+        Dim lOdd As New List(Of Integer)
+        For i As Integer = 1 To 20
+            Invoke(f, "NewGame")
+            Dim lImages As List(Of SpriteClass) = Field(f, "m_Images")
+            If lListOf(lImages.Find(Function(s) s.m_ID = 1)) <> 0 Then lOdd.Add(lListOf(lImages.Find(Function(s) s.m_ID = 0)))
+        Next
+        Assert.Contains(lOdd, Function(l) l <> 0)
+        Done(f)
+    End Sub
+
+    <Fact>
     Public Sub MakeSameImageLocksEachPieceInItsPlaceAndReturnsAWrongDrop()
         Dim f = Open(New MakeSameImage)
         Dim lParts As List(Of SpriteClass) = Field(f, "m_PickImages")
