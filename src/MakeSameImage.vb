@@ -154,12 +154,13 @@ Public Class MakeSameImage
 
     Private Sub LoadThemePos()
         Dim myFile As String = AppPath() & "data\sameimage\" & m_ThemeName & ".txt"
+        Dim myStream As StreamReader = Nothing
 
         Try
             ' The file holds two lines per piece, X then Y, in piece order. A line that does not
             ' convert to a number raises an error, which ends up in the message box below. Later
             ' pieces then keep their old values.
-            Dim myStream As New StreamReader(myFile)
+            myStream = New StreamReader(myFile)
 
             For Each image As SpriteClass In m_PickImages
                 image.m_DataRect.X = myStream.ReadLine()
@@ -170,6 +171,7 @@ Public Class MakeSameImage
             myStream.Dispose()
             myStream = Nothing
         Catch ex As Exception
+            If myStream IsNot Nothing Then myStream.Dispose()
             MsgBox("LoadThemePos failed: " & ex.Message, MsgBoxStyle.Critical, Title:=Language.g_Title)
         End Try
     End Sub
@@ -225,7 +227,7 @@ Public Class MakeSameImage
             m_Grabbed.Invalidate()
         Else
             For Each image As SpriteClass In m_PickImages
-                If image.IsUnder(e.X, e.Y, False) Then
+                If image.IsUnder(e.X, e.Y, False) And image.m_bActive Then
                     Me.Cursor = Cursors.Hand
 
                     Exit For
