@@ -62,6 +62,29 @@ Public Class PuzzleTests
     End Sub
 
     <Fact>
+    Public Sub MatchImageClosesOnFoldersOfUnequalCountsInItsFirstRound()
+        Dim f = Open(New MatchImage)
+        f.m_ThemePath = Path.Combine(Path.GetTempPath(), "puzzle_uneven")
+        Items(f.m_ThemePath, "a1", "a2", "b1", "b2", "c1", "c2")
+        For Each lSub As String In {"a2", "b2", "c2"}
+            File.Delete(Path.Combine(f.m_ThemePath, lSub, "item5.png"))
+        Next
+        CType(Field(f, "m_FileListA"), List(Of String)).Clear()
+        CType(Field(f, "m_FileListB"), List(Of String)).Clear()
+        Dim lTimer As New Timer With {.Interval = 300}
+        AddHandler lTimer.Tick, Sub()
+                                    For Each lBox As Form In Application.OpenForms.Cast(Of Form)().Where(Function(b) b IsNot f).ToArray()
+                                        lBox.Close()
+                                    Next
+                                End Sub
+        lTimer.Start()
+        Invoke(f, "NewGame")
+        Pump(300)
+        lTimer.Dispose()
+        Assert.True(f.IsDisposed)
+    End Sub
+
+    <Fact>
     Public Sub RemoveWrongFliesTheOddPictureOffAndRefusesAnother()
         Dim f = Open(New RemoveWrong)
         Dim lImages As List(Of SpriteClass) = Field(f, "m_Images")
@@ -72,6 +95,21 @@ Public Class PuzzleTests
         Pump(4000, Function() f.NewGameTimer.Enabled)
         Assert.True(lOdd.m_Rect.Bottom < 0 Or lOdd.m_Rect.Top > f.ClientRectangle.Height)
         Assert.True(f.NewGameTimer.Enabled)
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub RemoveWrongTakesTheOddPictureFromAnyOtherList()
+        Dim f = Open(New RemoveWrong)
+        Dim lLists As List(Of WordList) = Field(f, "m_WordLists")
+        Dim lListOf = Function(s As SpriteClass) lLists.FindIndex(Function(l) CType(Field(l, "m_WordDataList"), List(Of WordDataClass)).Exists(Function(w) g_SpeechPath & w.word & ".wav" = s.m_Speech))
+        Dim lOdd As New List(Of Integer)
+        For i As Integer = 1 To 20
+            Invoke(f, "NewGame")
+            Dim lImages As List(Of SpriteClass) = Field(f, "m_Images")
+            If lListOf(lImages.Find(Function(s) s.m_ID = 1)) <> 0 Then lOdd.Add(lListOf(lImages.Find(Function(s) s.m_ID = 0)))
+        Next
+        Assert.Contains(lOdd, Function(l) l <> 0)
         Done(f)
     End Sub
 
@@ -164,6 +202,22 @@ Public Class PuzzleTests
         Assert.Equal(-1, Field(f, "m_SelA"))
         Pump(1000, Function() f.NewGameTimer.Enabled)
         Assert.True(f.NewGameTimer.Enabled)
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub ImagePartPuzzleNextDropsTheSelectedTile()
+        Init()
+        Dim lLevel As Integer = g_Profile.m_Level(2)
+        g_Profile.m_Level(2) = 2
+        Dim f = Open(New ImagePartPuzzle)
+        Dim lParts As List(Of SpriteClass) = Field(f, "m_PuzzleParts")
+        Hit(f, lParts.FindLast(Function(p) p.m_bActive))
+        g_Profile.m_Level(2) = 0
+        Hit(f, f.m_NextBtn)
+        g_Profile.m_Level(2) = lLevel
+        Assert.Equal(4, lParts.Count)
+        Assert.Equal(-1, Field(f, "m_SelA"))
         Done(f)
     End Sub
 
