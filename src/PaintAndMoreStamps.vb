@@ -160,10 +160,12 @@ Public Class PaintAndMoreStamps
     Private Sub LoadAnims()
 
         If m_Anims.Count() = 0 Then
-            ' Each animation is found by its first frame, a file ending in 0.png.
+            ' Each animation is found by its first frame, a file ending in 0.png. A file ending in
+            ' 10.png beside its animation's 0.png is that animation's eleventh frame, so it is skipped.
             Dim lFiles() As String = Directory.GetFiles(AppPath() + "gfx\paintandmore\anim\", "*0.png")
 
             For Each lFile In lFiles
+                If lFile.EndsWith("10.png") AndAlso File.Exists(lFile.Substring(0, lFile.Length - 6) + "0.png") Then Continue For
                 Dim lNewSprite As New SpriteClass
                 ' Strips the trailing 0.png, 5 characters, so anim\cat0.png gives base anim\cat.
                 ' Frames cat0 to cat10 are then loaded in order, skipping missing numbers.
@@ -221,18 +223,17 @@ Public Class PaintAndMoreStamps
 
         rowNum = 1
 
-        ' Count / aColNum is a Double rounded to the nearest whole number on assignment, so 12 / 5
-        ' = 2.4 gives 2 rows.
+        ' Count / aColNum is rounded up, so 12 / 5 = 2.4 gives 3 rows and 2 / 5 gives 1.
         If m_StampType = StampType.BACKGROUND Then
-            rowNum = m_Backgrounds.Count / aColNum
+            rowNum = Math.Ceiling(m_Backgrounds.Count / aColNum)
         End If
 
         If m_StampType = StampType.IMAGES Then
-            rowNum = m_Images.Count / aColNum
+            rowNum = Math.Ceiling(m_Images.Count / aColNum)
         End If
 
         If m_StampType = StampType.ANIMATIONS Then
-            rowNum = m_Anims.Count / aColNum
+            rowNum = Math.Ceiling(m_Anims.Count / aColNum)
         End If
 
         r = 5 * g_HPerc

@@ -137,6 +137,45 @@ Public Class PaintTests
         For Each lOld As String In Directory.GetFiles(Scenes(), "PaintTrip*") : File.Delete(lOld) : Next
     End Sub
 
+    ''' <summary>Opens the animation picker, checks its grid (aCount animations, all inside it) and cancels it.</summary>
+    Private Sub PickerHolds(ByVal aCount As Integer)
+        Dim f = Open(New PaintAndMore)
+        Dim lAnims As List(Of SpriteClass) = Nothing, lClient As Rectangle
+        Answer(Sub(d)
+                   lAnims = Field(d, "m_Anims") : lClient = d.ClientRectangle
+               End Sub, DialogResult.Cancel)
+        Hit(f, "m_MainButtons", 4)
+        Assert.Equal(aCount, lAnims.Count)
+        For Each s As SpriteClass In lAnims
+            Assert.True(lClient.Contains(Rectangle.Round(s.m_Rect)))
+        Next
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub AnimationPickerListsEachAnimationOnceWithinItsGrid()
+        Dim lDir As String = AppPath().Replace("\", "/") & "gfx/paintandmore/anim/"
+        Directory.CreateDirectory(lDir & "away")
+        Try
+            ' Two animations, one of eleven frames (its last frame ends in 10.png), then six.
+            For i As Integer = 0 To 10
+                File.Copy(lDir & "ball" & Math.Min(i, 9) & ".png", lDir & "pta" & i & ".png")
+            Next
+            For Each lName As String In {"ball", "fish", "sun"}
+                For Each lFile As String In Directory.GetFiles(lDir, lName & "*") : File.Move(lFile, lDir & "away/" & Path.GetFileName(lFile)) : Next
+            Next
+            File.Copy(lDir & "pta0.png", lDir & "ptb0.png")
+            PickerHolds(2)
+            For Each lFile As String In Directory.GetFiles(lDir & "away") : File.Move(lFile, lDir & Path.GetFileName(lFile)) : Next
+            File.Copy(lDir & "pta0.png", lDir & "ptc0.png")
+            PickerHolds(6)
+        Finally
+            For Each lFile As String In Directory.GetFiles(lDir & "away") : File.Move(lFile, lDir & Path.GetFileName(lFile)) : Next
+            Directory.Delete(lDir & "away")
+            For Each lFile As String In Directory.GetFiles(lDir, "pt*") : File.Delete(lFile) : Next
+        End Try
+    End Sub
+
     <Fact>
     Public Sub DeleteRemovesTheSceneAndItsPictures()
         Dim f = Open(New PaintAndMore)
