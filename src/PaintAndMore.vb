@@ -788,6 +788,8 @@ Public Class PaintAndMore : Inherits GameBaseForm
             m_SndFiles(i).CloseMedia()
         Next
         CleanUpSpriteList(m_Animations)
+        ' Undo copies belong to the scene being replaced.
+        ClearUndoImages()
     End Sub
 
     ''' <summary>
@@ -861,6 +863,7 @@ Public Class PaintAndMore : Inherits GameBaseForm
             sr.Close()
             sr.Dispose()
         Catch ex As Exception
+            If (sr IsNot Nothing) Then sr.Close()
             Return False
         End Try
         Return True

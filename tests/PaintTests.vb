@@ -121,11 +121,14 @@ Public Class PaintTests
         Dim lSound As String = Path.GetFileName(Directory.GetFiles(Scenes() & "audio")(0))
         Done(f)
         f = Open(New PaintAndMore)
+        Stroke(f, 100, 500, 300, 500)
         Answer(Sub(d)
                    Dim lList As ListBox = CType(d, PaintAndMoreLoad).FileList
                    lList.SelectedIndex = lList.Items.IndexOf("PaintTrip")
                End Sub, DialogResult.OK)
         Hit(f, "m_FunctionButtons", 1)
+        ' Undo right after the load keeps the loaded frame: the copy taken before the load is gone.
+        Hit(f, "m_FunctionButtons", 2)
         Assert.False(White(Frame(f, 0), 200, 100) Or White(Frame(f, 1), 200, 400))
         Assert.True(White(Frame(f, 0), 200, 400) And White(Frame(f, 1), 200, 100))
         Assert.Equal(lSound, Path.GetFileName(CType(Field(f, "m_SndFiles"), MMedia())(0).m_Path))
