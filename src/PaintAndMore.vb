@@ -910,6 +910,9 @@ Public Class PaintAndMore : Inherits GameBaseForm
             s.Close()
             s.Dispose()
         Catch ex As Exception
+            ' The user is told, so a failed save is not taken for a saved scene.
+            If (s IsNot Nothing) Then s.Close()
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, g_Title)
             Return False
         End Try
         Return True

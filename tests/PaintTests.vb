@@ -140,6 +140,22 @@ Public Class PaintTests
         For Each lOld As String In Directory.GetFiles(Scenes(), "PaintTrip*") : File.Delete(lOld) : Next
     End Sub
 
+    <Fact>
+    Public Sub AFailedSaveIsToldToTheUser()
+        Dim f = Open(New PaintAndMore)
+        ' A folder in the scene file's place makes writing it fail (access denied).
+        Directory.CreateDirectory(Scenes() & "PaintFail.pam")
+        Dim lTold As Boolean = False
+        Answer(Sub(d)
+                   CType(d, PaintAndMoreText).TextInput.Text = "PaintFail"
+                   Answer(Sub(m) lTold = True, DialogResult.OK)
+               End Sub, DialogResult.OK)
+        Hit(f, "m_FunctionButtons", 0)
+        Directory.Delete(Scenes() & "PaintFail.pam")
+        Assert.True(lTold)
+        Done(f)
+    End Sub
+
     ''' <summary>Opens the animation picker, checks its grid (aCount animations, all inside it) and cancels it.</summary>
     Private Sub PickerHolds(ByVal aCount As Integer)
         Dim f = Open(New PaintAndMore)
