@@ -45,10 +45,11 @@ Public Class PaintAndMoreLoad
 
                 'Delete all images (if there), should be 5 at most
                 DeleteImages(m_PaintFile)
-                ' If deleting the .pam throws, its images are kept and the list is not refreshed.
+                ' If deleting the .pam throws, its images are kept, the list is not refreshed and
+                ' the user is told why.
                 LoadPaintFiles()
             Catch ex As Exception
-
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, g_Title)
             End Try
         End If
 

@@ -71,7 +71,8 @@ Public Class PaintAndMoreSounds
                 ' Overwrite is on, so importing a file with an existing name replaces that clip.
                 lSelectedSound.CopyTo(g_DataPath & "paintandmore\" & g_Lang & "\audio\" & lSelectedSound.Name, True)
                 LoadSoundFiles()
-                SoundList.Text = lSelectedSound.Name
+                ' List items have no ".wav", so the name is cut the same way to select the new sound.
+                SoundList.Text = lSelectedSound.Name.Substring(0, lSelectedSound.Name.Length - 4)
             Catch ex As Exception
                 MsgBox(ex.ToString, MsgBoxStyle.Exclamation, g_Title)
             End Try
