@@ -121,11 +121,14 @@ Public Class PaintTests
         Dim lSound As String = Path.GetFileName(Directory.GetFiles(Scenes() & "audio")(0))
         Done(f)
         f = Open(New PaintAndMore)
+        Stroke(f, 100, 500, 300, 500)
         Answer(Sub(d)
                    Dim lList As ListBox = CType(d, PaintAndMoreLoad).FileList
                    lList.SelectedIndex = lList.Items.IndexOf("PaintTrip")
                End Sub, DialogResult.OK)
         Hit(f, "m_FunctionButtons", 1)
+        ' Undo right after the load keeps the loaded frame: the copy taken before the load is gone.
+        Hit(f, "m_FunctionButtons", 2)
         Assert.False(White(Frame(f, 0), 200, 100) Or White(Frame(f, 1), 200, 400))
         Assert.True(White(Frame(f, 0), 200, 400) And White(Frame(f, 1), 200, 100))
         Assert.Equal(lSound, Path.GetFileName(CType(Field(f, "m_SndFiles"), MMedia())(0).m_Path))
@@ -135,6 +138,61 @@ Public Class PaintTests
         Assert.True(White(Frame(f, 1), 200, 250))
         Done(f)
         For Each lOld As String In Directory.GetFiles(Scenes(), "PaintTrip*") : File.Delete(lOld) : Next
+    End Sub
+
+    <Fact>
+    Public Sub AFailedSaveIsToldToTheUser()
+        Dim f = Open(New PaintAndMore)
+        ' A folder in the scene file's place makes writing it fail (access denied).
+        Directory.CreateDirectory(Scenes() & "PaintFail.pam")
+        Dim lTold As Boolean = False
+        Answer(Sub(d)
+                   CType(d, PaintAndMoreText).TextInput.Text = "PaintFail"
+                   Answer(Sub(m) lTold = True, DialogResult.OK)
+               End Sub, DialogResult.OK)
+        Hit(f, "m_FunctionButtons", 0)
+        Directory.Delete(Scenes() & "PaintFail.pam")
+        Assert.True(lTold)
+        Done(f)
+    End Sub
+
+    ''' <summary>Opens the animation picker, checks its grid (aCount animations, all inside it) and cancels it.</summary>
+    Private Sub PickerHolds(ByVal aCount As Integer)
+        Dim f = Open(New PaintAndMore)
+        Dim lAnims As List(Of SpriteClass) = Nothing, lClient As Rectangle
+        Answer(Sub(d)
+                   lAnims = Field(d, "m_Anims") : lClient = d.ClientRectangle
+               End Sub, DialogResult.Cancel)
+        Hit(f, "m_MainButtons", 4)
+        Assert.Equal(aCount, lAnims.Count)
+        For Each s As SpriteClass In lAnims
+            Assert.True(lClient.Contains(Rectangle.Round(s.m_Rect)))
+        Next
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub AnimationPickerListsEachAnimationOnceWithinItsGrid()
+        Dim lDir As String = AppPath().Replace("\", "/") & "gfx/paintandmore/anim/"
+        Directory.CreateDirectory(lDir & "away")
+        Try
+            ' Two animations, one of eleven frames (its last frame ends in 10.png), then six.
+            For i As Integer = 0 To 10
+                File.Copy(lDir & "ball" & Math.Min(i, 9) & ".png", lDir & "pta" & i & ".png")
+            Next
+            For Each lName As String In {"ball", "fish", "sun"}
+                For Each lFile As String In Directory.GetFiles(lDir, lName & "*") : File.Move(lFile, lDir & "away/" & Path.GetFileName(lFile)) : Next
+            Next
+            File.Copy(lDir & "pta0.png", lDir & "ptb0.png")
+            PickerHolds(2)
+            For Each lFile As String In Directory.GetFiles(lDir & "away") : File.Move(lFile, lDir & Path.GetFileName(lFile)) : Next
+            File.Copy(lDir & "pta0.png", lDir & "ptc0.png")
+            PickerHolds(6)
+        Finally
+            For Each lFile As String In Directory.GetFiles(lDir & "away") : File.Move(lFile, lDir & Path.GetFileName(lFile)) : Next
+            Directory.Delete(lDir & "away")
+            For Each lFile As String In Directory.GetFiles(lDir, "pt*") : File.Delete(lFile) : Next
+        End Try
     End Sub
 
     <Fact>
