@@ -81,6 +81,7 @@ Public Class LetterToImage
         CleanUpSpriteList(m_Images)
 
         m_Bubble.CleanUp()
+        m_Owl.CleanUp()
 
         m_BubbleSnd.CloseMedia()
 
@@ -167,13 +168,12 @@ Public Class LetterToImage
                 tmpImage.m_Rect.X = m_Rnd.Next(m_StopBtn.m_Rect.Height, stackW - tmpImage.m_Rect.Width - (m_StopBtn.m_Rect.Height * 2))
 
                 good = True
+                If tmpImage.m_Rect.IntersectsWith(m_StopBtn.m_Rect) Then good = False
+                If tmpImage.m_Rect.IntersectsWith(m_NextBtn.m_Rect) Then good = False
                 For Each tmpSprite As SpriteClass In m_Images
                     If tmpImage.m_Rect.IntersectsWith(tmpSprite.m_Rect) Then
                         good = False
                     End If
-
-                    If tmpImage.m_Rect.IntersectsWith(m_StopBtn.m_Rect) Then good = False
-                    If tmpImage.m_Rect.IntersectsWith(m_NextBtn.m_Rect) Then good = False
 
 
                     If Not good Then Exit For
