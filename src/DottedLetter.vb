@@ -184,6 +184,7 @@ Public Class DottedLetter
             ' index.
             m_DottedLetters.Add(tempDSprite)
         Next
+        Call tempGraphics.Dispose()
 
         'Set position
         Dim tempTotalLetterWidth As Integer = 0
