@@ -502,7 +502,9 @@ Public Class LetterMaze
             ' over it.
             e.Graphics.FillRectangle(Brushes.White, Rectangle.Round(m_TableRects(pNum)))
             If m_TableLetters(pNum).m_bActive Then
-                e.Graphics.FillRectangle(New SolidBrush(m_BgColor), Rectangle.Round(m_TableRects(pNum)))
+                Using pBrush As New SolidBrush(m_BgColor)
+                    e.Graphics.FillRectangle(pBrush, Rectangle.Round(m_TableRects(pNum)))
+                End Using
             End If
 
             m_TableLetters(pNum).Draw(e.Graphics, True)
