@@ -271,7 +271,7 @@ Public Class Alphabet : Inherits GameBaseForm
             If m_NumFunny < 5 Then
                 If m_FunnyIndex = 0 Then
                     Dim aRndGen As New Random(Date.Now.Millisecond)
-                    m_FunnyIndex = aRndGen.Next(1, m_NormalLetters.Count)
+                    m_FunnyIndex = aRndGen.Next(1, m_NormalLetters.Count + 1)
                 End If
                 Dim aFunny As SpriteClass = CType(m_FunnyLetters(m_FunnyIndex), SpriteClass)
                 Dim aNormal As SpriteClass = CType(m_NormalLetters(m_FunnyIndex), SpriteClass)
