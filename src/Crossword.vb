@@ -660,6 +660,7 @@ Public Class Crossword
         Dim lIndex As Long
         Dim lIndex2 As Long
         Dim lDir As Long
+        Dim lStep As Long
         Dim lDrawRect As Rectangle
 
         ' Marks from the previous preview are cleared so DrawErrors shows only this placement.
@@ -700,6 +701,7 @@ Public Class Crossword
         For lIndex2 = 0 To Len(aWordData.word) - 1
             'Draw letter from a word
             lIndex = lIndex + lDir
+            lStep = lDir
             If (lIndex <= UBound(gCrossGrid)) Then
 
                 ' A turn marker on the cell just reached changes the step for the following
@@ -710,11 +712,13 @@ Public Class Crossword
                 m_DrawRectF.X = gCrossGrid(lIndex).X
                 m_DrawRectF.Y = gCrossGrid(lIndex).Y
 
-                aGraphics.DrawString(aWordData.m_Letter(lIndex2), m_Font, m_DrawBrush, m_DrawRectF, m_DrawFormat)
+                If m_Font Is Nothing = False Then
+                    aGraphics.DrawString(aWordData.m_Letter(lIndex2), m_Font, m_DrawBrush, m_DrawRectF, m_DrawFormat)
+                End If
 
-                ' Moving right onto a first-column cell means the word ran off the right edge.
-                ' This is checked only when the word starts horizontally.
-                If (gCrossGrid(lIndex).isRowStart = True And gWordHDir = True) Then
+                ' Moving right onto a first-column cell means the word ran off the right edge,
+                ' whether it started right or turned right.
+                If (gCrossGrid(lIndex).isRowStart = True And lStep = 1) Then
                     gInfoStr = "Ordet är utanför korsordet."
                     gWordPosOK = False
                     gCrossGrid(lIndex).isWrong = True

@@ -168,6 +168,29 @@ Public Class WordsTests
     End Sub
 
     <Fact>
+    Public Sub CrosswordPreviewsAWordAfterAResizeAndFlagsItsWrap()
+        Dim f As Form = Open(New CrosswordGame)
+        Dim lCross As Crossword = Field(f, "m_Cross")
+        Dim lWord As New WordDataClass
+        lWord.word = "CATS"
+        For i As Integer = 0 To 3
+            lWord.m_Letter(i) = lWord.word(i)
+        Next
+        lCross.CleanGrid()
+        ' Down from the picture cell at row 0, column 7; the turn at column 7 of row 1 sends the
+        ' word right, off the edge after column 8.
+        lCross.gGridIndex = 7
+        lCross.gWordHDir = False
+        lCross.gCrossGrid(7 + lCross.gCols).isTurnRight = True
+        lCross.ChangeSize(lCross.gWidth, lCross.gHeight)
+        Using g As Graphics = f.CreateGraphics()
+            lCross.DrawCurrentWord(g, lWord)
+        End Using
+        Assert.False(lCross.gWordPosOK)
+        Done(f)
+    End Sub
+
+    <Fact>
     Public Sub WordSearchFindsEveryHiddenWord()
         Dim f As Form = Open(New WordSearch)
         Dim lGrid() As CrossGridData = CType(Field(f, "m_Cross"), Crossword).gCrossGrid
