@@ -243,68 +243,70 @@ Public Class Crossword
         CleanGrid()
 
         Dim aStreamReader As New System.IO.StreamReader(aPath, System.Text.Encoding.UTF8)
+        ' Closed in Finally, so a short or bad file that throws does not leave the file open.
+        Try
+            ' Skips the background colour line that Save writes first. gBackColor is not restored from
+            ' it.
+            aStreamReader.ReadLine()
 
-        ' Skips the background colour line that Save writes first. gBackColor is not restored from
-        ' it.
-        aStreamReader.ReadLine()
+            i = 0
 
-        i = 0
-
-        Do Until aStreamReader.EndOfStream()
-            ' The grid must already be sized for the file's puzzle. Records beyond the last cell
-            ' are ignored, and cells without a record keep their cleaned state.
-            If i > UBound(gCrossGrid) Then
-                Exit Do
-            End If
-
-            ' Each cell is 18 lines in exactly the order Save writes them. Changing either side
-            ' misaligns every later cell. A file that ends mid-record makes ReadLine return
-            ' Nothing, and ToUpper then throws.
-            gCrossGrid(i).word = aStreamReader.ReadLine().ToUpper
-            gCrossGrid(i).wordSound = aStreamReader.ReadLine
-            gCrossGrid(i).type = aStreamReader.ReadLine
-            gCrossGrid(i).imageStr = aStreamReader.ReadLine
-            gCrossGrid(i).letter = aStreamReader.ReadLine().ToUpper
-            gCrossGrid(i).headId(0) = aStreamReader.ReadLine
-            gCrossGrid(i).headId(1) = aStreamReader.ReadLine
-            gCrossGrid(i).letterIndex(0) = aStreamReader.ReadLine()
-            gCrossGrid(i).letterIndex(1) = aStreamReader.ReadLine()
-            gCrossGrid(i).LetterSound(0) = aStreamReader.ReadLine
-            gCrossGrid(i).LetterSound(1) = aStreamReader.ReadLine
-
-            gCrossGrid(i).isTurnRight = aStreamReader.ReadLine
-            gCrossGrid(i).isTurnDown = aStreamReader.ReadLine
-            gCrossGrid(i).isBlockRightImg = aStreamReader.ReadLine
-            gCrossGrid(i).isBlockDownImg = aStreamReader.ReadLine
-            gCrossGrid(i).isGoRightImg = aStreamReader.ReadLine
-            gCrossGrid(i).isGoDownImg = aStreamReader.ReadLine
-            gCrossGrid(i).bgColor = Color.White
-
-            ' The saved cell colour is read only to keep the lines aligned and is then discarded.
-            ' Every loaded cell starts white.
-            Dim aValue As String = aStreamReader.ReadLine
-
-            If gCrossGrid(i).imageStr <> "" Then
-                Dim aPath1 As String = g_ImagePath & gCrossGrid(i).imageStr
-                Dim aPath2 As String = g_ImagePath & gCrossGrid(i).imageStr
-                If System.IO.File.Exists(aPath1) Then
-                    gCrossGrid(i).m_Image = New Bitmap(FilePath(aPath1))
-                    gCrossGrid(i).LoadAnimation(gCrossGrid(i).imageStr)
-
-
-                ElseIf System.IO.File.Exists(aPath2) Then
-                    gCrossGrid(i).m_Image = New Bitmap(FilePath(aPath2))
-                Else
-                    gCrossGrid(i).m_Image = New Bitmap(FilePath(AppPath() & "gfx\crossword\missing.bmp"))
+            Do Until aStreamReader.EndOfStream()
+                ' The grid must already be sized for the file's puzzle. Records beyond the last cell
+                ' are ignored, and cells without a record keep their cleaned state.
+                If i > UBound(gCrossGrid) Then
+                    Exit Do
                 End If
-            End If
 
-            i = i + 1
-        Loop
+                ' Each cell is 18 lines in exactly the order Save writes them. Changing either side
+                ' misaligns every later cell. A file that ends mid-record makes ReadLine return
+                ' Nothing, and ToUpper then throws.
+                gCrossGrid(i).word = aStreamReader.ReadLine().ToUpper
+                gCrossGrid(i).wordSound = aStreamReader.ReadLine
+                gCrossGrid(i).type = aStreamReader.ReadLine
+                gCrossGrid(i).imageStr = aStreamReader.ReadLine
+                gCrossGrid(i).letter = aStreamReader.ReadLine().ToUpper
+                gCrossGrid(i).headId(0) = aStreamReader.ReadLine
+                gCrossGrid(i).headId(1) = aStreamReader.ReadLine
+                gCrossGrid(i).letterIndex(0) = aStreamReader.ReadLine()
+                gCrossGrid(i).letterIndex(1) = aStreamReader.ReadLine()
+                gCrossGrid(i).LetterSound(0) = aStreamReader.ReadLine
+                gCrossGrid(i).LetterSound(1) = aStreamReader.ReadLine
 
-        aStreamReader.Close()
-        aStreamReader.Dispose()
-        aStreamReader = Nothing
+                gCrossGrid(i).isTurnRight = aStreamReader.ReadLine
+                gCrossGrid(i).isTurnDown = aStreamReader.ReadLine
+                gCrossGrid(i).isBlockRightImg = aStreamReader.ReadLine
+                gCrossGrid(i).isBlockDownImg = aStreamReader.ReadLine
+                gCrossGrid(i).isGoRightImg = aStreamReader.ReadLine
+                gCrossGrid(i).isGoDownImg = aStreamReader.ReadLine
+                gCrossGrid(i).bgColor = Color.White
+
+                ' The saved cell colour is read only to keep the lines aligned and is then discarded.
+                ' Every loaded cell starts white.
+                Dim aValue As String = aStreamReader.ReadLine
+
+                If gCrossGrid(i).imageStr <> "" Then
+                    Dim aPath1 As String = g_ImagePath & gCrossGrid(i).imageStr
+                    Dim aPath2 As String = g_ImagePath & gCrossGrid(i).imageStr
+                    If System.IO.File.Exists(aPath1) Then
+                        gCrossGrid(i).m_Image = New Bitmap(FilePath(aPath1))
+                        gCrossGrid(i).LoadAnimation(gCrossGrid(i).imageStr)
+
+
+                    ElseIf System.IO.File.Exists(aPath2) Then
+                        gCrossGrid(i).m_Image = New Bitmap(FilePath(aPath2))
+                    Else
+                        gCrossGrid(i).m_Image = New Bitmap(FilePath(AppPath() & "gfx\crossword\missing.bmp"))
+                    End If
+                End If
+
+                i = i + 1
+            Loop
+        Finally
+            aStreamReader.Close()
+            aStreamReader.Dispose()
+            aStreamReader = Nothing
+        End Try
 
     End Sub
     Public Sub Save(ByVal aFilename As String)
