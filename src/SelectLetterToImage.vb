@@ -214,8 +214,10 @@ Public Class SelectLetterToImage
         Loop While g.MeasureString(showWord, tempSprite.GetTextFont()).ToSize().Width > ClientRectangle.Width * 0.7
 
         tempSprite.CleanUp()
+        g.Dispose()
 
-        m_Image.SetTextFontSize(textHeight)
+        ' The loop has stepped textHeight one below the size that fitted.
+        m_Image.SetTextFontSize((textHeight + 1) * g_HPerc)
     End Sub
 
     Private Sub ShowWord()

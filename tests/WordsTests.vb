@@ -191,6 +191,17 @@ Public Class WordsTests
     End Sub
 
     <Fact>
+    Public Sub SelectLetterToImageScalesTheWordToTheScreen()
+        Init()
+        Dim lHPerc As Single = g_HPerc
+        g_HPerc = 0.5F
+        Dim f As Form = Open(New SelectLetterToImage)
+        g_HPerc = lHPerc
+        Assert.Equal(75, CType(Field(f, "m_Image"), SpriteClass).GetTextFontSize())
+        Done(f)
+    End Sub
+
+    <Fact>
     Public Sub WordSearchFindsEveryHiddenWord()
         Dim f As Form = Open(New WordSearch)
         Dim lGrid() As CrossGridData = CType(Field(f, "m_Cross"), Crossword).gCrossGrid
