@@ -55,7 +55,8 @@ Public Class WordDataClass
 
     Public Sub LoadImage(ByVal aFileName As String, Optional ByVal aTextFlag As Boolean = False)
         If imagePic IsNot Nothing Then
-            CleanUp()
+            imagePic.Dispose()
+            imagePic = Nothing
         End If
 
         ' A missing file leaves imagePic as Nothing.

@@ -202,6 +202,20 @@ Public Class WordsTests
     End Sub
 
     <Fact>
+    Public Sub WordDataKeepsTheWordWhenItsImageIsLoadedAgain()
+        Dim f As Form = Open(New SelectLetterToImage)
+        Dim lWord As WordDataClass = Field(f, "m_WordData")
+        Dim lCopy As New WordDataClass
+        lCopy.Copy(lWord, True)
+        lCopy.Copy(lWord, True)
+        Assert.NotNull(lCopy.imagePic)
+        Assert.Equal(lWord.word, lCopy.word)
+        Assert.Equal(lWord.m_Letter(0), lCopy.m_Letter(0))
+        lCopy.CleanUp()
+        Done(f)
+    End Sub
+
+    <Fact>
     Public Sub WordSearchFindsEveryHiddenWord()
         Dim f As Form = Open(New WordSearch)
         Dim lGrid() As CrossGridData = CType(Field(f, "m_Cross"), Crossword).gCrossGrid
