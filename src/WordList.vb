@@ -74,8 +74,9 @@ Public Class WordList
         ' m_Name changes only on success.
         CleanUp()
 
+        Dim oStreamReader As System.IO.StreamReader = Nothing
         Try
-            Dim oStreamReader As New System.IO.StreamReader(aWordList, System.Text.Encoding.UTF8)
+            oStreamReader = New System.IO.StreamReader(aWordList, System.Text.Encoding.UTF8)
             Dim oWordData As WordDataClass
             ' Record layout: word, plural, image, speech and sfx, then one line per letterSound
             ' slot. Past the end of the file ReadLine returns Nothing, so a short last record gets
@@ -118,6 +119,7 @@ Public Class WordList
             oStreamReader.Dispose()
             oStreamReader = Nothing
         Catch ex As Exception
+            If oStreamReader IsNot Nothing Then oStreamReader.Close()
             MsgBox("Internal Error. Could not load wordlist. LoadWordList: " & ex.Message, _
                 CType(MsgBoxStyle.Critical + MsgBoxStyle.OkOnly + MsgBoxStyle.DefaultButton1, MsgBoxStyle), Language.g_Title)
             Return False
