@@ -276,8 +276,8 @@ Public Class HangBird
 
         If NewGameTimer.Enabled = True Then Return
 
-        ' Clicking the bird replays the word's speech instead of guessing.
-        If m_BuildAnim.IsUnder(e.X, e.Y, False) Then
+        ' Clicking the bird or the picture replays the word's speech instead of guessing.
+        If m_BuildAnim.IsUnder(e.X, e.Y, False) OrElse m_Image.IsUnder(e.X, e.Y, False) Then
             m_Image.PlaySpeech()
             Return
         End If
