@@ -36,6 +36,7 @@ Public Class SortWords
         m_MoveTimer.Stop()
         RemoveHandler m_MoveTimer.Tick, AddressOf MoveTimer_Tick
         CleanUpSpriteList(m_Birds)
+        CleanUpSpriteList(m_HelpLetters)
         m_Door.CleanUp()
         m_TopOpening.CleanUp()
         m_PlaceSnd.CloseMedia()
