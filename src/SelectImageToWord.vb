@@ -136,7 +136,7 @@ Public Class SelectImageToWord
         ' Example with 4 pictures and g_WPerc = 1: width 800, offsetX = 40, cols = 2, so w = (800
         ' - 120) / 2 = 340.
         w = (placeRect.Width - ((cols + 1) * offsetX)) / cols
-        h = (placeRect.Height - (3 * offsetX)) / 2
+        h = (placeRect.Height - (3 * offsetY)) / 2
         Dim startX As Integer = placeRect.X + offsetX
         Dim startY As Integer = placeRect.Y + offsetY
         Dim nextRect As Rectangle
