@@ -168,6 +168,54 @@ Public Class WordsTests
     End Sub
 
     <Fact>
+    Public Sub CrosswordPreviewsAWordAfterAResizeAndFlagsItsWrap()
+        Dim f As Form = Open(New CrosswordGame)
+        Dim lCross As Crossword = Field(f, "m_Cross")
+        Dim lWord As New WordDataClass
+        lWord.word = "CATS"
+        For i As Integer = 0 To 3
+            lWord.m_Letter(i) = lWord.word(i)
+        Next
+        lCross.CleanGrid()
+        ' Down from the picture cell at row 0, column 7; the turn at column 7 of row 1 sends the
+        ' word right, off the edge after column 8.
+        lCross.gGridIndex = 7
+        lCross.gWordHDir = False
+        lCross.gCrossGrid(7 + lCross.gCols).isTurnRight = True
+        lCross.ChangeSize(lCross.gWidth, lCross.gHeight)
+        Using g As Graphics = f.CreateGraphics()
+            lCross.DrawCurrentWord(g, lWord)
+        End Using
+        Assert.False(lCross.gWordPosOK)
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub SelectLetterToImageScalesTheWordToTheScreen()
+        Init()
+        Dim lHPerc As Single = g_HPerc
+        g_HPerc = 0.5F
+        Dim f As Form = Open(New SelectLetterToImage)
+        g_HPerc = lHPerc
+        Assert.Equal(75, CType(Field(f, "m_Image"), SpriteClass).GetTextFontSize())
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub WordDataKeepsTheWordWhenItsImageIsLoadedAgain()
+        Dim f As Form = Open(New SelectLetterToImage)
+        Dim lWord As WordDataClass = Field(f, "m_WordData")
+        Dim lCopy As New WordDataClass
+        lCopy.Copy(lWord, True)
+        lCopy.Copy(lWord, True)
+        Assert.NotNull(lCopy.imagePic)
+        Assert.Equal(lWord.word, lCopy.word)
+        Assert.Equal(lWord.m_Letter(0), lCopy.m_Letter(0))
+        lCopy.CleanUp()
+        Done(f)
+    End Sub
+
+    <Fact>
     Public Sub WordSearchFindsEveryHiddenWord()
         Dim f As Form = Open(New WordSearch)
         Dim lGrid() As CrossGridData = CType(Field(f, "m_Cross"), Crossword).gCrossGrid
