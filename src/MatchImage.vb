@@ -162,8 +162,9 @@ Public Class MatchImage : Inherits GameBaseForm
         ' This starts at -1 so the first NextImage call shows picture 0.
         m_ImgIndex = -1
 
-        ' Without matching folders there is nothing to play, and the message box has said why.
-        If Not LoadThemeFiles() Then
+        ' Without matching folders in the first round there is nothing to play, and the message
+        ' box has said why. A later round keeps the files it has.
+        If Not LoadThemeFiles() And m_FileListA.Count = 0 Then
             Me.Close()
             Exit Sub
         End If
