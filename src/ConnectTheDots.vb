@@ -78,6 +78,7 @@ Public Class ConnectTheDots
 
     '-----------------------------------------------------------------------------
     Private Sub StopTimers()
+        AnimTimer.Stop()
         NewGameTimer.Stop()
         m_ShowTimer.Stop()
     End Sub

@@ -228,4 +228,19 @@ Public Class NumbersTests
         Done(f)
     End Sub
 
+    <Fact>
+    Public Sub ConnectTheDotsClickAfterTheLastDotLeavesTheNextWordsDots()
+        Dim f = Open(New ConnectTheDots)
+        For Each lDot In CType(Field(f, "m_PosList"), List(Of SpriteClass))
+            Hit(f, lDot)
+        Next
+        Pump(4000, Function() f.NewGameTimer.Tag = 3)
+        Click(f, f.ClientRectangle.Width \ 2, f.ClientRectangle.Height \ 2) ' again, in the pause
+        Pump(5000, Function() Field(f, "m_bDrawLines"))
+        Assert.True(Field(f, "m_bDrawLines")) ' the next word
+        Pump(1000)
+        Assert.True(Field(f, "m_bDrawLines")) ' its dots still shown
+        Done(f)
+    End Sub
+
 End Class
