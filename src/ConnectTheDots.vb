@@ -164,7 +164,7 @@ Public Class ConnectTheDots
                 ' Both axes use the height factor, matching the background, which is scaled to the
                 ' client height keeping its ratio. For example, X 400 with g_HPerc 0.5 and
                 ' background X -60 gives 200 - 60 = 140.
-                aSprite.SetPos(CDbl(aPosX) * g_HPerc - System.Math.Abs(m_Background.m_Rect.X), CDbl(aPosY) * g_HPerc - m_Background.m_Rect.Y)
+                aSprite.SetPos(CDbl(aPosX) * g_HPerc + m_Background.m_Rect.X, CDbl(aPosY) * g_HPerc - m_Background.m_Rect.Y)
                 aSprite.SetText((CDbl(aRow) + 1).ToString, True)
                 aSprite.SetTextFontSize(16 * g_HPerc)
 
@@ -315,8 +315,10 @@ Public Class ConnectTheDots
                 ' The trailing line is not drawn during the pause after the last dot.
                 If (AnimTimer.Enabled = False) Then
                     If ((Not (m_LastPos Is Nothing)) AndAlso (m_LastPos.m_bActive = True)) Then
-                        e.Graphics.DrawLine(m_ActiveOuterPen, m_LastPos.GetMiddleX(), m_LastPos.GetMiddleY(), MousePosition.X, MousePosition.Y)
-                        e.Graphics.DrawLine(m_ActiveInnerPen, m_LastPos.GetMiddleX(), m_LastPos.GetMiddleY(), MousePosition.X, MousePosition.Y)
+                        ' MousePosition is in screen coordinates; the line is drawn in the form's.
+                        Dim aMouse As Point = Me.PointToClient(MousePosition)
+                        e.Graphics.DrawLine(m_ActiveOuterPen, m_LastPos.GetMiddleX(), m_LastPos.GetMiddleY(), aMouse.X, aMouse.Y)
+                        e.Graphics.DrawLine(m_ActiveInnerPen, m_LastPos.GetMiddleX(), m_LastPos.GetMiddleY(), aMouse.X, aMouse.Y)
                     End If
                 End If
 
