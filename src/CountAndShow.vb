@@ -63,6 +63,7 @@ Public Class CountAndShow
         'clean up image classes
         m_Image.CleanUp()
         m_ImgNumbers.CleanUp()
+        m_SectionMarker.CleanUp()
     End Sub
 
     Private Sub SetupForm()

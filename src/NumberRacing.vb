@@ -63,6 +63,7 @@ Public Class NumberRacing
 
     Private Sub NumberRacing_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Disposed
         RemoveHandler m_UpdateTimer.Tick, AddressOf UpdateTimer_Tick
+        m_UpdateTimer.Dispose()
         Me.AnimTimer.Stop()
         Me.m_Background.CleanUp()
         Me.m_OpeningBlock.CleanUp()
