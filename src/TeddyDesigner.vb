@@ -279,13 +279,14 @@ Public Class TeddyDesigner
                 Dim lList = m_CatAllList(i)
                 Dim lImg = lList(m_IndexList(i))
                 ' For pick-list images, m_ID is the mirror state. The first click mirrors the
-                ' shown image; the next click moves on to the following image and wraps to the
-                ' first.
+                ' shown image; the next click mirrors it back and moves on to the following
+                ' image, wrapping to the first.
                 If lImg.m_ID = 0 Then
                     lImg.m_ID = 1
                     MirrorImage(lImg.GetImage(0))
                 Else
                     lImg.m_ID = 0
+                    MirrorImage(lImg.GetImage(0))
                     m_IndexList(i) += 1
                     If m_IndexList(i) >= lList.Count Then m_IndexList(i) = 0
                 End If
@@ -369,9 +370,9 @@ Public Class TeddyDesigner
         Call ToogleInterface(False)
         Application.DoEvents()
 
+        Dim lDlg As New SaveFileDialog
         Try
-            Dim lDlg As New SaveFileDialog
-            lDlg.FileName = Language.g_Title & " " & m_ThemeList(m_GameType) & " " & Date.Today
+            lDlg.FileName = Language.g_Title & " " & m_ThemeName & " " & Date.Today.ToString("yyyy-MM-dd")
             lDlg.InitialDirectory = System.Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
             lDlg.CheckPathExists = True
             lDlg.Filter = "PNG(*.png)|*.png|BMP(*.bmp)|*.bmp"
@@ -387,11 +388,13 @@ Public Class TeddyDesigner
                 Else
                     lImg.Save(lDlg.FileName, Drawing.Imaging.ImageFormat.Png)
                 End If
+                lImg.Dispose()
             End If
-            lDlg.Dispose()
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Error")
+        Finally
+            lDlg.Dispose()
         End Try
 
         Call ToogleInterface(True)
