@@ -307,6 +307,7 @@ Public Class TeddyDress
 
         For Each sprite As SpriteClass In m_PlacedImages
             sprite.CleanBitmaps()
+            sprite.m_Text = ""
         Next
 
         Me.Refresh()
@@ -385,6 +386,7 @@ Public Class TeddyDress
             ' frame.
             For Each sprite As SpriteClass In m_PlacedImages
                 sprite.CleanBitmaps()
+                sprite.m_Text = ""
             Next
             m_DressMode = True
             m_Teddy.NextFrame(True, True)
@@ -440,6 +442,7 @@ Public Class TeddyDress
                 If pixel.A = 0 And pixel.R = 0 And pixel.G = 0 And pixel.B = 0 Then Continue For
                 PlayRndDressSound()
                 sprite.CleanBitmaps()
+                sprite.m_Text = ""
                 sprite.m_bVisible = False
                 ' Only the removed item's area is repainted.
                 Me.Invalidate(Rectangle.Round(sprite.m_Rect))
@@ -504,9 +507,9 @@ Public Class TeddyDress
         ToogleInterface(False)
         Application.DoEvents()
 
+        Dim dia As New SaveFileDialog
         Try
-            Dim dia As New SaveFileDialog
-            dia.FileName = Language.g_Title + " " + Date.Today
+            dia.FileName = Language.g_Title + " " + Date.Today.ToString("yyyy-MM-dd")
             dia.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
             dia.CheckPathExists = True
             dia.Filter = "PNG(*.png)|*.png|BMP(*.bmp)|*.bmp"
@@ -522,10 +525,12 @@ Public Class TeddyDress
                 Else
                     image.Save(dia.FileName, Imaging.ImageFormat.Png)
                 End If
+                image.Dispose()
             End If
-            dia.Dispose()
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Error")
+        Finally
+            dia.Dispose()
         End Try
 
         ToogleInterface(True)
