@@ -98,6 +98,57 @@ Public Class TeddyTests
         Assert.NotEqual(Color.Lime.ToArgb(), lImage.GetPixel(lImage.Width - 1, lImage.Height \ 2).ToArgb())
         Hit(f, Field(f, "m_NextBtnList")(1))
         Assert.Equal(Color.Lime.ToArgb(), lImage.GetPixel(lImage.Width - 1, lImage.Height \ 2).ToArgb())
+        ' Mirror and move on for every picture of the slot: the first one comes back unmirrored.
+        For i As Integer = 2 To 2 * Field(f, "m_CatAllList")(1).Count
+            Hit(f, Field(f, "m_NextBtnList")(1))
+        Next
+        Assert.Equal(Color.Lime.ToArgb(), lImage.GetPixel(0, lImage.Height \ 2).ToArgb())
+        Done(f)
+    End Sub
+
+    <Fact>
+    Public Sub TeddyDressPutsBackAPieceThatWasTakenOff()
+        Dim f = Open(New TeddyDress)
+        Dim lHeads As List(Of SpriteClass) = Field(f, "m_HeadImages")
+        lHeads(1).CleanUp() : lHeads.RemoveAt(1) ' one head to choose from
+        Dim lHead As SpriteClass = Field(f, "m_PlacedImages")(0)
+        Hit(f, lHeads(0))
+        Click(f, lHead.GetMiddleX(), lHead.m_Rect.Y + 20)
+        Hit(f, lHeads(0))
+        Assert.Equal(1, lHead.GetNumFrames())
+        Hit(f, f.m_NextBtn)
+        Hit(f, lHeads(0))
+        Assert.Equal(1, lHead.GetNumFrames())
+        Done(f)
+    End Sub
+
+    ''' <summary>Saves through the game's own save dialog, accepting its default name; returns the new files.</summary>
+    Private Function SaveWithDefaultName(ByVal aForm As Form) As String()
+        Dim lHome As String = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+        Dim lOld As New List(Of String)(Directory.GetFiles(lHome))
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each lF As Form In Application.OpenForms
+                                   If lF.Modal AndAlso lF.Visible AndAlso lF.AcceptButton IsNot Nothing Then lF.AcceptButton.PerformClick() : Return
+                               Next
+                           End Sub
+        t.Start()
+        Invoke(aForm, "SaveForm")
+        t.Stop()
+        Dim lNew = Array.FindAll(Directory.GetFiles(lHome), Function(s) Not lOld.Contains(s))
+        Array.ForEach(lNew, Sub(s) File.Delete(s))
+        Return lNew
+    End Function
+
+    <Fact>
+    Public Sub TeddyDesignerAndTeddyDressSaveUnderTheirDefaultName()
+        Dim f = Open(New TeddyDesigner With {.m_ThemeIndex = 2})
+        Dim lSaved = SaveWithDefaultName(f)
+        Assert.Single(lSaved)
+        Assert.Contains(" snowman ", lSaved(0))
+        Done(f)
+        f = Open(New TeddyDress)
+        Assert.Single(SaveWithDefaultName(f))
         Done(f)
     End Sub
 
