@@ -135,7 +135,7 @@ Public Class TeddyTests
         t.Start()
         Invoke(aForm, "SaveForm")
         t.Stop()
-        Dim lNew = Array.FindAll(Directory.GetFiles(lHome), Function(s) Not lOld.Contains(s))
+        Dim lNew = Array.FindAll(Directory.GetFiles(lHome, "*.png"), Function(s) Not lOld.Contains(s))
         Array.ForEach(lNew, Sub(s) File.Delete(s))
         Return lNew
     End Function
