@@ -47,7 +47,6 @@ Module CrossCommon
         ' Returns the bare file name without folder or ".mcr", for example "...\small\abc.mcr"
         ' gives "abc". Empty input or another extension gives "".
         Dim tmpResultPath As String = ""
-        Dim tmpResult As String
         If (aCrossPath = "") Then
             Return tmpResultPath
         End If
@@ -57,8 +56,7 @@ Module CrossCommon
         Dim tmpPos As Long = InStrRev(aCrossPath, "\", -1, CompareMethod.Text)
 
         If (aCrossPath.Substring(Len(aCrossPath) - 4) = ".mcr") Then
-            tmpResult = aCrossPath.Substring(tmpPos, Len(aCrossPath) - tmpPos - 4)
-            tmpResultPath = tmpResult
+            tmpResultPath = aCrossPath.Substring(tmpPos, Len(aCrossPath) - tmpPos - 4)
         End If
 
         Return tmpResultPath

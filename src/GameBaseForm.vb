@@ -84,7 +84,7 @@ Public Class GameBaseForm
         Dim T As Integer
         Dim pStar As SpriteClass
         ' Five stars, each with frame 0 unlit and frame 1 lit.
-        For T = 1 To 5 + 0
+        For T = 1 To 5
             pStar = New SpriteClass
             pStar.Load(AppPath() + "gfx\interface\star0.png", g_WPerc, g_HPerc, Me)
             pStar.Load(AppPath() + "gfx\interface\star1.png", g_WPerc, g_HPerc, Me)
@@ -459,7 +459,7 @@ Public Class GameBaseForm
             Dim nHeight As Integer = Me.ClientRectangle.Height * 0.095
             Dim nXOff As Integer = 0
             Dim nYOff As Integer = 0
-            Dim nColumn As Integer = 0
+            Dim nRowWidth As Integer = 0
             Dim nXSpace As Integer = 15 * g_WPerc
 
             'compute number line total width
@@ -468,14 +468,14 @@ Public Class GameBaseForm
                 ' widths plus spacing, less half a spacing, then centered: nine 40 px numbers with
                 ' 15 px spacing give 495 - 7.5, about 488 px.
                 pNum.SetHeight(nHeight)
-                nColumn += pNum.m_Rect.Width
-                nColumn += nXSpace
+                nRowWidth += pNum.m_Rect.Width
+                nRowWidth += nXSpace
             Next
             'remove spacing at the end
-            nColumn = nColumn - (nXSpace * 0.5)
+            nRowWidth = nRowWidth - (nXSpace * 0.5)
 
             'Set start
-            nXOff = (Me.ClientRectangle.Width * 0.5) - (nColumn * 0.5)
+            nXOff = (Me.ClientRectangle.Width * 0.5) - (nRowWidth * 0.5)
             nYOff = (Me.ClientRectangle.Height * 0.8) '8/10 height
 
             'setup positions

@@ -159,15 +159,15 @@ Public Class MMedia
 
     Public Function Length() As Long
         Dim ReturnString As String = Space(255)
-        Dim NumericString As Long = 0
+        Dim NumericValue As Long = 0
 
         ' Length is read in milliseconds. An unparseable reply gives 0.
         ErrMsg(mciSendString("Set " & m_Alias & " time format milliseconds", "", 0, IntPtr.Zero))
         ErrMsg(mciSendString("Status " & m_Alias & " length", ReturnString, Len(ReturnString), IntPtr.Zero))
         ReturnString = Trim(ReturnString)
 
-        Long.TryParse(ReturnString, NumericString)
-        Return NumericString
+        Long.TryParse(ReturnString, NumericValue)
+        Return NumericValue
 
     End Function
 

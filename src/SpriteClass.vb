@@ -384,11 +384,11 @@ Public Class SpriteClass
 
         'Centers Sprite on X-Axis (in parent rect, but works with any rect)
         '(#31)
-        Dim aHashOldX As Integer = m_Rect.X
+        Dim aOldX As Integer = m_Rect.X
         ' For example, rect X 100 W 400 and sprite W 100 give X = 100 + 200 - 50 = 250. The return
         ' value is the shift applied, here 250 minus the old X.
         m_Rect.X = aRect.X + aRect.Width * 0.5 - m_Rect.Width * 0.5
-        Return CInt(m_Rect.X - aHashOldX)
+        Return CInt(m_Rect.X - aOldX)
 
     End Function
 

@@ -173,14 +173,14 @@ Public Class WordList
         Dim sUniqueLetterColl As New Collection
         For Each uWord As WordDataClass In m_WordDataList
             Dim sLetter As String = uWord.word.Substring(0, 1)
-            Dim bUniqueLetter As Boolean = False
+            Dim bLetterFound As Boolean = False
             For i As Integer = 1 To sUniqueLetterColl.Count
                 If (sLetter = sUniqueLetterColl.Item(i)) Then
-                    bUniqueLetter = True
+                    bLetterFound = True
                     Exit For
                 End If
             Next
-            If (bUniqueLetter = False) Then
+            If (bLetterFound = False) Then
                 sUniqueLetterColl.Add(sLetter)
             End If
         Next

@@ -70,7 +70,7 @@ Module Language
         End If
         If Not System.IO.Directory.Exists(g_DataPath) Then
             ' Declining the prompt aborts startup rather than running without a data folder.
-            If MsgBox(GetLangString(36) & " " & g_DataPath & " ?", MsgBoxStyle.YesNo, "Data") <> MsgBoxResult.Yes Then
+            If MsgBox(GetLangString(MainStrings.CREATEDATAFOLDER) & " " & g_DataPath & " ?", MsgBoxStyle.YesNo, "Data") <> MsgBoxResult.Yes Then
                 Return False
             End If
             Try
@@ -79,7 +79,7 @@ Module Language
                 ' files.
                 My.Computer.FileSystem.CopyDirectory(AppPath() & "data", g_DataPath, False)
             Catch ex As Exception
-                MsgBox(GetLangString(31) & " (" & g_DataPath & ")", MsgBoxStyle.Critical, "Data")
+                MsgBox(GetLangString(MainStrings.DATAERROR) & " (" & g_DataPath & ")", MsgBoxStyle.Critical, "Data")
                 Return False
             End Try
         End If
@@ -184,7 +184,7 @@ Module Language
     End Enum
 
     ''' <summary>
-    ''' DATAERROR (31) and CREATEDATAFOLDER (36) match the literal ids used in CheckDataPath.
+    ''' Zero-based line indexes into strings.txt, as for CrossEditorStrings.
     ''' </summary>
     Public Enum MainStrings As Integer
         _MAIN = 0
