@@ -29,15 +29,15 @@ Public Class AboutForm
             '
             'Texts and locations
             '
-            PedagogyHeader.Text = GetLangString(38)
+            PedagogyHeader.Text = GetLangString(MainStrings.PEDAGOGY)
             Pedagogy.Text = "Maria Lindqvist" & vbCrLf & "Sunfield Learning Co" & vbCrLf & "www.sunfield.example"
-            ProgramHeader.Text = GetLangString(40)
+            ProgramHeader.Text = GetLangString(MainStrings.DEVELOPMENT)
             Program.Text = "Peter Holm" & vbCrLf & "Oakridge Software Co" & vbCrLf & "www.oakridge.example"
-            GraphicsHeader.Text = GetLangString(39)
+            GraphicsHeader.Text = GetLangString(MainStrings.GRAPHICS)
             Graphics.Text = "Sara Berg"
-            VoiceHeader.Text = GetLangString(41)
+            VoiceHeader.Text = GetLangString(MainStrings.VOICE)
             Voice.Text = "Lena Ek"
-            MusicHeader.Text = GetLangString(42)
+            MusicHeader.Text = GetLangString(MainStrings.MUSIC)
             Music.Text = "Jonas Lindqvist" & vbCrLf & "Olof Strand"
 
             ' Each label is centred on a column at a fraction of the client width, e.g. 0.33 ×

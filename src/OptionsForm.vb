@@ -38,7 +38,7 @@ Public Class OptionsForm
         Me.Bounds = Screen.PrimaryScreen.Bounds
         Me.SuspendLayout()
         ' Set before SetupForm so the label is centered using the width of its real text.
-        InfoLabel.Text = GetLangString(10)
+        InfoLabel.Text = GetLangString(MainStrings.INFOTEXT)
         ' LoadGfx must run before SetupForm and ProfileToInterface, because both index into the
         ' lists it fills.
         LoadGfx()
@@ -83,25 +83,25 @@ Public Class OptionsForm
             myBtn.m_TextData = myBtnTxt(j)
             m_GameBtnList.Add(myBtn)
             j += 1
-            LoadButtonList(m_LevelBtnList, "level", GetLangString(11))
+            LoadButtonList(m_LevelBtnList, "level", GetLangString(MainStrings.LEVEL))
             j += 1
-            LoadButtonList(m_CapitalBtnList, "capital", GetLangString(12))
+            LoadButtonList(m_CapitalBtnList, "capital", GetLangString(MainStrings.UPPERCASE))
             j += 1
-            LoadButtonList(m_MusicBtnList, "music", GetLangString(13))
+            LoadButtonList(m_MusicBtnList, "music", GetLangString(MainStrings.MUSICONOFF))
             j += 1
-            LoadButtonList(m_EndMusicBtnList, "endmusic", GetLangString(14))
+            LoadButtonList(m_EndMusicBtnList, "endmusic", GetLangString(MainStrings.ENDMUSICONOFF))
             j += 1
-            LoadButtonList(m_HelpSpeechBtnList, "helpspeech", GetLangString(15))
+            LoadButtonList(m_HelpSpeechBtnList, "helpspeech", GetLangString(MainStrings.HELPSPEECHONOFF))
             j += 1
-            LoadButtonList(m_MenuStopBtnList, "menustop", GetLangString(16))
+            LoadButtonList(m_MenuStopBtnList, "menustop", GetLangString(MainStrings.MENUSTOPONOFF))
             j += 1
-            LoadButtonList(m_GameStopBtnList, "gamestop", GetLangString(17))
+            LoadButtonList(m_GameStopBtnList, "gamestop", GetLangString(MainStrings.GAMESTOPONOFF))
             j += 1
-            LoadButtonList(m_NextBtnList, "menunext", GetLangString(18))
+            LoadButtonList(m_NextBtnList, "menunext", GetLangString(MainStrings.NEXTBTNONOFF))
             j += 1
-            LoadButtonList(m_StarBtnList, "star", GetLangString(19))
+            LoadButtonList(m_StarBtnList, "star", GetLangString(MainStrings.STARONOFF))
             j += 1
-            LoadButtonList(m_MascotBtnList, "mascot", GetLangString(20))
+            LoadButtonList(m_MascotBtnList, "mascot", GetLangString(MainStrings.MASCOTONOFF))
         Next
         m_OffTick.Load(AppPath() & "gfx\buttons\off.png", g_WPerc, g_HPerc, Me)
     End Sub
@@ -293,7 +293,7 @@ Public Class OptionsForm
     Private Sub StopBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopBtn.MouseEnter
         StopBtn.BackgroundImage.Dispose()
         StopBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\gamestop1.png"))
-        InfoLabel.Text = GetLangString(21)
+        InfoLabel.Text = GetLangString(MainStrings.SAVEANDEXIT)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
     End Sub
 
@@ -317,7 +317,7 @@ Public Class OptionsForm
     End Sub
 
     Private Sub LockOffBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LockOffBtn.MouseEnter
-        InfoLabel.Text = GetLangString(22)
+        InfoLabel.Text = GetLangString(MainStrings.LOCKBUTTONS)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
 
     End Sub
@@ -325,7 +325,7 @@ Public Class OptionsForm
     Private Sub LockBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LockBtn.MouseEnter
         LockBtn.BackgroundImage.Dispose()
         LockBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\lock1.png"))
-        InfoLabel.Text = GetLangString(22)
+        InfoLabel.Text = GetLangString(MainStrings.LOCKBUTTONS)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
 
     End Sub
@@ -348,7 +348,7 @@ Public Class OptionsForm
     Private Sub ManualBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManualBtn.MouseEnter
         ManualBtn.BackgroundImage.Dispose()
         ManualBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\manual1.png"))
-        InfoLabel.Text = GetLangString(23)
+        InfoLabel.Text = GetLangString(MainStrings.MANUAL)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
 
     End Sub
@@ -370,7 +370,7 @@ Public Class OptionsForm
     Private Sub GuideBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GuideBtn.MouseEnter
         GuideBtn.BackgroundImage.Dispose()
         GuideBtn.BackgroundImage = Bitmap.FromFile(FilePath(AppPath() & "gfx\buttons\guide1.png"))
-        InfoLabel.Text = GetLangString(24)
+        InfoLabel.Text = GetLangString(MainStrings.GUIDE)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
     End Sub
 
@@ -398,13 +398,12 @@ Public Class OptionsForm
     End Sub
 
     Private Sub CopyrightBtn_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyrightBtn.MouseEnter
-        InfoLabel.Text = GetLangString(25)
+        InfoLabel.Text = GetLangString(MainStrings.ABOUT)
         InfoLabel.Left = Me.ClientRectangle.Width * 0.5 - InfoLabel.Width * 0.5
     End Sub
 
     Private Sub OptionsForm_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
-        Dim i As Integer = 1
-        For k As Integer = i To m_GameBtnList.Count - 1
+        For k As Integer = 1 To m_GameBtnList.Count - 1
             If m_LevelBtnList(k).IsUnder(e.X, e.Y, False) Then
                 m_LevelBtnList(k).m_ID += 1
                 ' Cycles 0, 1, 2, 3, then back to 0.
@@ -466,9 +465,8 @@ Public Class OptionsForm
         m_LastPoint = e.Location
         Me.Cursor = Cursors.Default
         ' Resets to the default hint. CheckIfUnder replaces it if a button is under the cursor.
-        InfoLabel.Text = GetLangString(10)
-        Dim i As Integer = 1
-        For k As Integer = i To m_GameBtnList.Count - 1
+        InfoLabel.Text = GetLangString(MainStrings.INFOTEXT)
+        For k As Integer = 1 To m_GameBtnList.Count - 1
             CheckIfUnder(m_LevelBtnList(k), e.X, e.Y)
             CheckIfUnder(m_CapitalBtnList(k), e.X, e.Y)
             CheckIfUnder(m_MusicBtnList(k), e.X, e.Y)
@@ -500,8 +498,7 @@ Public Class OptionsForm
     ''' m_ID is 0.
     ''' </summary>
     Private Sub OptionsForm_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        Dim i As Integer = 1
-        For k As Integer = i To m_GameBtnList.Count - 1
+        For k As Integer = 1 To m_GameBtnList.Count - 1
             m_GameBtnList(k).Draw(e.Graphics, False)
             m_LevelBtnList(k).Draw(e.Graphics, False)
             m_LevelBtnList(k).DrawString(e.Graphics, False)

@@ -102,16 +102,16 @@ Public Class Profile
             sw.WriteLine(m_Name)
 
             For i = 0 To NUM_OPT
-                sw.WriteLine(CInt(m_Level(i)))
-                sw.WriteLine(CInt(m_Capital(i)))
-                sw.WriteLine(CInt(m_Music(i)))
-                sw.WriteLine(CInt(m_EndMusic(i)))
-                sw.WriteLine(CInt(m_HelpSpeech(i)))
-                sw.WriteLine(CInt(m_MenuStopBtn(i)))
-                sw.WriteLine(CInt(m_GameStopBtn(i)))
-                sw.WriteLine(CInt(m_NextBtn(i)))
-                sw.WriteLine(CInt(m_Star(i)))
-                sw.WriteLine(CInt(m_Mascot(i)))
+                sw.WriteLine(m_Level(i))
+                sw.WriteLine(m_Capital(i))
+                sw.WriteLine(m_Music(i))
+                sw.WriteLine(m_EndMusic(i))
+                sw.WriteLine(m_HelpSpeech(i))
+                sw.WriteLine(m_MenuStopBtn(i))
+                sw.WriteLine(m_GameStopBtn(i))
+                sw.WriteLine(m_NextBtn(i))
+                sw.WriteLine(m_Star(i))
+                sw.WriteLine(m_Mascot(i))
             Next
 
             sw.Close()

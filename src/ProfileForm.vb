@@ -12,7 +12,7 @@ Public Class ProfileForm
     Private Sub ProfileForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         BackColor = Color.FromArgb(142, 207, 245)
 
-        Me.Text = GetLangString(2)
+        Me.Text = GetLangString(MainStrings.SELECTPROFILE)
         SetToolTips()
         LoadProfileList()
     End Sub
@@ -44,14 +44,14 @@ Public Class ProfileForm
             Exit Sub
         End If
 
-        Dim ProfName As String = InputBox(GetLangString(3), g_Title)
+        Dim ProfName As String = InputBox(GetLangString(MainStrings.NEWPROFILE), g_Title)
         Dim fi As FileInfo
-        Dim Found As Boolean = False
+        Dim EmptyOK As Boolean = False
 
         ' Validation runs before the empty check, so a cancelled InputBox, which returns "", must
         ' pass CheckCharacterInput to reach the quiet exit.
-        If (CheckCharacterInput(ProfName, Found) = False) Then
-            MsgBox(GetLangString(4), MsgBoxStyle.Exclamation, g_Title)
+        If (CheckCharacterInput(ProfName, EmptyOK) = False) Then
+            MsgBox(GetLangString(MainStrings.INCORRECTPROFILE), MsgBoxStyle.Exclamation, g_Title)
             inEvent = False
             Exit Sub
         End If
@@ -65,7 +65,7 @@ Public Class ProfileForm
 
         ' An existing profile is never overwritten.
         If (fi.Exists = True) Then
-            MsgBox(GetLangString(5), MsgBoxStyle.Exclamation, g_Title)
+            MsgBox(GetLangString(MainStrings.PROFILENOTNEW), MsgBoxStyle.Exclamation, g_Title)
         Else
             ' g_Profile itself becomes the new default profile. The list is then reloaded and
             ' selects it.
@@ -87,9 +87,9 @@ Public Class ProfileForm
         ' do not delete profile
         If (ProfileList.Text = g_Title) Then Exit Sub
         ' The title profile and these three names can never be deleted.
-        If (ProfileList.Text = GetLangString(26)) Then Exit Sub
-        If (ProfileList.Text = GetLangString(27)) Then Exit Sub
-        If (ProfileList.Text = GetLangString(28)) Then Exit Sub
+        If (ProfileList.Text = GetLangString(MainStrings.EASY)) Then Exit Sub
+        If (ProfileList.Text = GetLangString(MainStrings.MEDIUM)) Then Exit Sub
+        If (ProfileList.Text = GetLangString(MainStrings.HARD)) Then Exit Sub
 
         inEvent = True
         fi = New FileInfo(g_ProfilePath + ProfileList.Text + ".pro")
@@ -134,10 +134,10 @@ Public Class ProfileForm
     End Sub
 
     Private Sub SetToolTips()
-        ToolTip1.SetToolTip(AddPic, GetLangString(3))
-        ToolTip1.SetToolTip(DelPic, GetLangString(6))
-        ToolTip1.SetToolTip(StopPic, GetLangString(7))
-        ToolTip1.SetToolTip(OKPic, GetLangString(8))
+        ToolTip1.SetToolTip(AddPic, GetLangString(MainStrings.NEWPROFILE))
+        ToolTip1.SetToolTip(DelPic, GetLangString(MainStrings.DELPROFILE))
+        ToolTip1.SetToolTip(StopPic, GetLangString(MainStrings.PROFILECANCEL))
+        ToolTip1.SetToolTip(OKPic, GetLangString(MainStrings.PROFILEOK))
     End Sub
 
 End Class

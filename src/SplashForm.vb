@@ -49,7 +49,7 @@ Public Class SplashForm
         End If
 
         ' The label is recentred because AutoSize changes its width with the new text.
-        LicenceNameLabel.Left = (CType(Me.ClientRectangle.Width, Double) * 0.5) - (CType(LicenceNameLabel.Width, Double) * 0.5)
+        LicenceNameLabel.Left = (Me.ClientRectangle.Width * 0.5) - (LicenceNameLabel.Width * 0.5)
 
         ' The timer starts only once every licence check has passed. The refused-beta path exits
         ' before this point.
@@ -64,12 +64,12 @@ Public Class SplashForm
             LicenceNameLabel.Text = g_Title + vbCrLf + g_Licence.GetName() + vbCrLf + g_Licence.GetExtra()
         End If
 
-        LicenceNameLabel.Left = (CType(Me.ClientRectangle.Width, Double) * 0.5) - (CType(LicenceNameLabel.Width, Double) * 0.5)
-        LicenceNameLabel.Top = (CType(Me.ClientRectangle.Height, Double) * 0.4) - (CType(LicenceNameLabel.Height, Double) * 0.5)
+        LicenceNameLabel.Left = (Me.ClientRectangle.Width * 0.5) - (LicenceNameLabel.Width * 0.5)
+        LicenceNameLabel.Top = (Me.ClientRectangle.Height * 0.4) - (LicenceNameLabel.Height * 0.5)
 
         VersionLabel.Font = New Font(g_DefFont, 20.0! * g_HPerc, FontStyle.Bold, GraphicsUnit.Pixel)
         VersionLabel.ForeColor = Color.White
-        VersionLabel.Text = "1.0"
+        VersionLabel.Text = VERSION
         VersionLabel.Left = Me.ClientRectangle.Right - VersionLabel.Width - (5.0! * g_WPerc)
         VersionLabel.Top = Me.ClientRectangle.Height - VersionLabel.Height - (5.0! * g_HPerc)
 
@@ -79,11 +79,11 @@ Public Class SplashForm
         ' The label sits 1.15 of its own height above the bottom, e.g. height 25 gives Top =
         ' clientHeight − 28.75.
         CopyLabel.Top = Me.ClientRectangle.Height - (CopyLabel.Height * 1.15)
-        CopyLabel.Left = (CType(Me.ClientRectangle.Width, Double) * 0.5) - (CType(CopyLabel.Width, Double) * 0.5)
+        CopyLabel.Left = (Me.ClientRectangle.Width * 0.5) - (CopyLabel.Width * 0.5)
 
         LeftTeddy.Height = LeftTeddy.Height * g_HPerc
         LeftTeddy.Left = 5
-        LeftTeddy.Top = (CType(Me.ClientRectangle.Height, Double) * 0.5) - (CType(LeftTeddy.Height, Double) * 0.5)
+        LeftTeddy.Top = (Me.ClientRectangle.Height * 0.5) - (LeftTeddy.Height * 0.5)
 
         RightTeddy.Height = RightTeddy.Height * g_HPerc
         RightTeddy.Left = Me.ClientRectangle.Width - RightTeddy.Width - 5

@@ -23,10 +23,10 @@ Public Class StartForm
         Me.Text = Language.g_Title
 
         'how much a reference image is stretched or squeezed from base image size
-        g_HPerc = Me.ClientRectangle.Height / 900.0
+        g_HPerc = Me.ClientRectangle.Height / g_ImgH
         ' Layout is designed for 1600x900. On a 1920x1080 client both factors are 1.2; on 1366x768
         ' they are about 0.854 and 0.853, so width and height can scale slightly differently.
-        g_WPerc = Me.ClientRectangle.Width / 1600.0
+        g_WPerc = Me.ClientRectangle.Width / g_ImgW
 
         ' Cancel on the splash ends the program before any profile is loaded.
         If SplashForm.ShowDialog(Me) = Windows.Forms.DialogResult.Cancel Then
