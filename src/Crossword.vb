@@ -412,14 +412,14 @@ Public Class Crossword
     End Function
     Public Function NextLetterIndex() As Long
         Dim lIndex As Long = 0
-        Dim lRtn As Long = 0
+        Dim lCount As Long = 0
         Dim lNextIndex As Integer = -1
         If gHeadIndex <> -1 Then
             lIndex = gGridIndex + 1
             ' Scans at most one full lap, starting after the current cell and wrapping to 0. It
             ' looks for a hidden letter owned by the head in either word slot; a crossing cell has
             ' a head in each slot.
-            For lRtn = 0 To UBound(gCrossGrid)
+            For lCount = 0 To UBound(gCrossGrid)
                 If ((lIndex <= UBound(gCrossGrid) AndAlso (gCrossGrid(lIndex).headId(0) = gHeadIndex Or gCrossGrid(lIndex).headId(1) = gHeadIndex)) _
                  AndAlso (gCrossGrid(lIndex).type = "letter" And (gCrossGrid(lIndex).isDataVisible = False))) Then
                     lNextIndex = lIndex
@@ -460,30 +460,30 @@ Public Class Crossword
         If gHeadIndex = -1 Then Exit Sub
 
         Dim lIndex As Integer
-        Dim lThisIsImage As Boolean
+        Dim lOnlyThisWord As Boolean
         Dim lCol As Integer
 
         For lIndex = 0 To UBound(gCrossGrid)
 
-            lThisIsImage = False
+            lOnlyThisWord = False
             lCol = -1
             ' A cell whose other slot is -1 belongs only to this word, so its content is wiped
             ' too. A cell shared with a crossing word keeps its letter and loses only this slot.
             If gCrossGrid(lIndex).headId(0) = gHeadIndex Then
                 lCol = 0
                 If gCrossGrid(lIndex).headId(1) = -1 Then
-                    lThisIsImage = True
+                    lOnlyThisWord = True
                 End If
             End If
             If gCrossGrid(lIndex).headId(1) = gHeadIndex Then
                 lCol = 1
                 If gCrossGrid(lIndex).headId(0) = -1 Then
-                    lThisIsImage = True
+                    lOnlyThisWord = True
                 End If
             End If
 
             If lCol <> -1 Then
-                If lThisIsImage = True Then
+                If lOnlyThisWord = True Then
                     gCrossGrid(lIndex).type = ""
                     gCrossGrid(lIndex).letter = ""
                     gCrossGrid(lIndex).imageStr = ""
@@ -835,7 +835,7 @@ Public Class Crossword
         Dim aStrSize As SizeF
         Dim lMaxWidth As Double
         Dim lMaxHeight As Double
-        Dim AmbTmp As String
+        Dim lLetter As String
 
         ' Tries pixel sizes from aMaxSize down to 8 and keeps the first where the widest and the
         ' tallest g_Alfabet entry both fit within aMaxSize. If none fits, aFont ends as Nothing
@@ -846,8 +846,8 @@ Public Class Crossword
 
             lMaxWidth = 0
             lMaxHeight = 0
-            For Each AmbTmp In g_Alfabet
-                aStrSize = aGraphics.MeasureString(AmbTmp, aFont)
+            For Each lLetter In g_Alfabet
+                aStrSize = aGraphics.MeasureString(lLetter, aFont)
                 If aStrSize.Width > lMaxWidth Then
                     lMaxWidth = aStrSize.Width
                 End If

@@ -79,21 +79,20 @@ Public Class CrosswordGame
         ToogleCommonButtons(g_Profile.m_GameStopBtn(GetMixID), g_Profile.m_NextBtn(GetMixID), False, True)
         ToogleCommonExtras(False, g_Profile.m_Mascot(GetMixID))
 
-        ' h holds the client width and w the height, so hg and wg are 75% of width and height.
-        Dim h As Integer = ClientRectangle.Width
-        Dim w As Integer = ClientRectangle.Height
-        Dim hg As Double = h * 0.75
+        Dim w As Integer = ClientRectangle.Width
+        Dim h As Integer = ClientRectangle.Height
         Dim wg As Double = w * 0.75
+        Dim hg As Double = h * 0.75
 
         m_Cross.gUseFrame = False
         m_Cross.gFrameColor = Color.Blue
         m_Cross.gUseFramePattern = False
         m_Cross.gFrameSize = 10
         m_Cross.SetDrawWidth(2)
-        m_Cross.ChangeSize(hg, wg)
+        m_Cross.ChangeSize(wg, hg)
         m_Cross.Left()
         ' Centred horizontally, with the top at 7% of the height scaled by g_HPerc.
-        m_Cross.SetPos(h * 0.5 - m_Cross.gWidth * 0.5, w * 0.07 * g_HPerc)
+        m_Cross.SetPos(w * 0.5 - m_Cross.gWidth * 0.5, h * 0.07 * g_HPerc)
 
         'Set the UI to the game
         Me.BackColor = System.Drawing.Color.FromArgb(173, 202, 130)
@@ -157,10 +156,10 @@ Public Class CrosswordGame
             sprite.m_ID = 0
         Next
         ' The slot chosen here receives the correct letter. m_ID 1 is what MouseDown checks.
-        Dim wrongIndex As Integer = m_Rnd.Next(0, m_HelpLetters.Count)
-        m_HelpLetters(wrongIndex).SetText(letter, False)
-        m_HelpLetters(wrongIndex).SetTextColor(Color.Green)
-        m_HelpLetters(wrongIndex).m_ID = 1
+        Dim correctIndex As Integer = m_Rnd.Next(0, m_HelpLetters.Count)
+        m_HelpLetters(correctIndex).SetText(letter, False)
+        m_HelpLetters(correctIndex).SetTextColor(Color.Green)
+        m_HelpLetters(correctIndex).m_ID = 1
     End Sub
 
     ''' <summary>

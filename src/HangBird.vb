@@ -152,17 +152,17 @@ Public Class HangBird
         ' fills every slot, this loop does not run.
         For i = aCounter To m_NumLetters - 1
             Dim tmpStr As String = ""
-            Dim aIsLetter As Boolean = True
+            Dim aIsUnique As Boolean = True
             Do
                 tmpStr = Language.g_Alfabet(m_Rnd.Next(0, Language.g_Alfabet.Count))
-                aIsLetter = True
+                aIsUnique = True
                 For Each aLetter As String In m_WordData.m_Letter
                     If tmpStr = aLetter Then
-                        aIsLetter = False
+                        aIsUnique = False
                         Exit For
                     End If
                 Next
-            Loop Until aIsLetter = True
+            Loop Until aIsUnique = True
             ' The filler is checked against the word's letters before upper-casing, so the check
             ' uses the letters as stored.
             If CommonModule.g_Profile.m_Capital(GetMixID()) = 1 Then

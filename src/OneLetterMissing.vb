@@ -62,7 +62,7 @@ Public Class OneLetterMissing
         m_Words.Clear()
 
         m_NumImages = 10
-        Dim Chances() As Integer = {4, 6, 8}
+        Dim ImageCounts() As Integer = {4, 6, 8}
 
         If g_Profile.m_Level(GetMixID()) = 0 Then
             m_NumImages = 4
@@ -79,7 +79,7 @@ Public Class OneLetterMissing
 
         If g_Profile.m_Level(GetMixID()) = 3 Then
             ' Next(0, 3) picks index 0 to 2, so 4, 6 or 8 images.
-            m_NumImages = Chances(m_Rnd.Next(0, 3))
+            m_NumImages = ImageCounts(m_Rnd.Next(0, 3))
         End If
 
         LoadImagesToPositions()
@@ -100,17 +100,17 @@ Public Class OneLetterMissing
     Private Sub LoadImagesToPositions()
         Dim RowIndex As Integer = 0
         ' Half the images go in each row, giving two rows. For example, a width of 1000 with 8
-        ' images gives NumRow 4, w 125, ww 62, Rw 686 and Sx 157.
-        Dim NumRow As Integer = CInt(m_NumImages * 0.5)
+        ' images gives NumPerRow 4, w 125, ww 62, Rw 686 and Sx 157.
+        Dim NumPerRow As Integer = CInt(m_NumImages * 0.5)
 
-        Dim w As Integer = CInt(Me.ClientRectangle.Width * 0.5 / NumRow)
+        Dim w As Integer = CInt(Me.ClientRectangle.Width * 0.5 / NumPerRow)
         If m_NumImages = 4 Then
             ' With 4 images a smaller share of the width keeps the two pictures per row from
             ' growing too large.
-            w = CInt(Me.ClientRectangle.Width * 0.35 / NumRow)
+            w = CInt(Me.ClientRectangle.Width * 0.35 / NumPerRow)
         End If
         Dim ww As Integer = CInt(w * 0.5)
-        Dim Rw As Integer = CInt(w * NumRow + (NumRow - 1) * ww)
+        Dim Rw As Integer = CInt(w * NumPerRow + (NumPerRow - 1) * ww)
         Dim Sx As Integer = CInt((Me.ClientRectangle.Width * 0.5) - Rw * 0.5)
         Dim Sy As Integer = CInt(m_ITopHeight)
         Dim h As Integer = CInt(Me.ClientRectangle.Height * 0.25)
@@ -128,7 +128,7 @@ Public Class OneLetterMissing
             Sx += w + ww
             RowIndex += 1
 
-            If RowIndex = NumRow Then
+            If RowIndex = NumPerRow Then
                 RowIndex = 0
                 ' The next row starts 1.4 image heights lower, leaving room for the word text
                 ' under each picture.
@@ -147,7 +147,7 @@ Public Class OneLetterMissing
 
         For Each Sprite As SpriteClass In m_Images
             Dim R As RectangleF = Sprite.m_Rect
-            Dim SlangWord As String = ""
+            Dim BlankedWord As String = ""
             Dim Index As Integer = 0
 
             If aRandomPos Then
@@ -156,9 +156,9 @@ Public Class OneLetterMissing
 
             For i As Integer = 0 To Sprite.m_Text.Length - 1
                 If i = Index Then
-                    SlangWord += "_"
+                    BlankedWord += "_"
                 Else
-                    SlangWord += Sprite.m_Text.Chars(i)
+                    BlankedWord += Sprite.m_Text.Chars(i)
                 End If
             Next
 
@@ -175,7 +175,7 @@ Public Class OneLetterMissing
             ' The full word is kept in m_Sound before SetText replaces the text with the blanked
             ' copy. The click check and the solved display both read it from here.
             Sprite.m_Sound = Sprite.m_Text
-            Sprite.SetText(SlangWord, R, Me)
+            Sprite.SetText(BlankedWord, R, Me)
             Sprite.m_TextRect.Y = Sprite.m_Rect.Bottom
         Next
 

@@ -87,12 +87,12 @@ Public Class SelectImageToWord
         ' Levels 0, 1 and 2 give 4, 6 and 8 pictures. Level 3 picks one of these at random, since
         ' Next(0, 3) returns 0 to 2. Any other level keeps 8.
         m_NumImages = 8
-        Dim speedLevels() As Integer = {4, 6, 8}
+        Dim imageCounts() As Integer = {4, 6, 8}
 
-        If g_Profile.m_Level(GetMixID()) = 0 Then m_NumImages = speedLevels(0)
-        If g_Profile.m_Level(GetMixID()) = 1 Then m_NumImages = speedLevels(1)
-        If g_Profile.m_Level(GetMixID()) = 2 Then m_NumImages = speedLevels(2)
-        If g_Profile.m_Level(GetMixID()) = 3 Then m_NumImages = speedLevels(m_Rnd.Next(0, 3))
+        If g_Profile.m_Level(GetMixID()) = 0 Then m_NumImages = imageCounts(0)
+        If g_Profile.m_Level(GetMixID()) = 1 Then m_NumImages = imageCounts(1)
+        If g_Profile.m_Level(GetMixID()) = 2 Then m_NumImages = imageCounts(2)
+        If g_Profile.m_Level(GetMixID()) = 3 Then m_NumImages = imageCounts(m_Rnd.Next(0, 3))
 
         LoadImagesToPositions()
         SetupCorrectWord()
@@ -109,7 +109,7 @@ Public Class SelectImageToWord
     End Sub
 
     Private Sub LoadImagesToPositions()
-        Dim rndPosNum As Integer = 0
+        Dim placedCount As Integer = 0
         ' Always two rows, each holding half the pictures. The counts are even, so the conversion
         ' is exact.
         Dim cols As Integer = m_NumImages * 0.5
@@ -157,8 +157,8 @@ Public Class SelectImageToWord
             m_Images.Add(newImage)
 
             startX += w + offsetX
-            rndPosNum += 1
-            If rndPosNum = cols Then
+            placedCount += 1
+            If placedCount = cols Then
                 startY += h + offsetY
                 startX = placeRect.X + offsetX
             End If

@@ -91,8 +91,8 @@ Public Class SelectLetterToImage
         m_WordData = m_WordList.NextWord()
         m_LetterIndex = 0
 
-        Dim speechLocation As String = AppPath() + "gfx\images\" + m_WordData.imageStr
-        m_Image.Load(speechLocation, g_WPerc, g_HPerc, Me)
+        Dim imagePath As String = AppPath() + "gfx\images\" + m_WordData.imageStr
+        m_Image.Load(imagePath, g_WPerc, g_HPerc, Me)
 
         m_Image.SetHeight(ClientRectangle.Height * 0.4, True)
         m_Image.LoadSpeech(g_SpeechPath + m_WordData.speech)
@@ -172,12 +172,12 @@ Public Class SelectLetterToImage
     End Sub
 
     Private Sub AddLetter(ByVal aLetter As String, ByVal aLetterSound As String, ByVal aRect As Rectangle)
-        Dim arrow As New SpriteClass
-        arrow.SetRect(aRect)
-        arrow.SetText(aLetter, aRect, Me)
-        arrow.SetTextColor(m_LetterColor)
-        arrow.LoadSpeech(g_SpeechLetterPath + aLetterSound + ".wav")
-        m_Letters.Add(arrow)
+        Dim letterSprite As New SpriteClass
+        letterSprite.SetRect(aRect)
+        letterSprite.SetText(aLetter, aRect, Me)
+        letterSprite.SetTextColor(m_LetterColor)
+        letterSprite.LoadSpeech(g_SpeechLetterPath + aLetterSound + ".wav")
+        m_Letters.Add(letterSprite)
     End Sub
 
     Private Sub SetImageLetters()

@@ -102,19 +102,19 @@ Public Class SelectWordToImage
         If m_NumWords = 6 Then row = 3
 
         ' For example, a width of 900 with three per row gives boxes 240 wide starting at x = 90.
-        Dim wpad As Integer = Me.ClientRectangle.Width * 0.8 / row
-        Dim hpad As Integer = Me.ClientRectangle.Height * 0.25
+        Dim boxW As Integer = Me.ClientRectangle.Width * 0.8 / row
+        Dim boxH As Integer = Me.ClientRectangle.Height * 0.25
         Dim x As Integer = Me.ClientRectangle.Width * 0.1
         Dim y As Integer = Me.ClientRectangle.Height * 0.6
 
         If m_NumWords = 2 Then
             ' Two words are centred instead. At width 900 each box is 225 wide and they span x =
             ' 225 to 675.
-            wpad = Me.ClientRectangle.Width * 0.5 / row
+            boxW = Me.ClientRectangle.Width * 0.5 / row
             x = Me.ClientRectangle.Width * 0.25
         End If
         If m_NumWords = 6 Then
-            hpad = Me.ClientRectangle.Height * 0.18
+            boxH = Me.ClientRectangle.Height * 0.18
             y = Me.ClientRectangle.Height * 0.55
         End If
 
@@ -123,19 +123,19 @@ Public Class SelectWordToImage
         ' word as a distractor. Clicks are matched by text, so a distractor equal to the target
         ' would also count as correct.
         For i As Integer = 1 To m_NumWords
-            Dim rect As New Rectangle(x, y, wpad, hpad)
+            Dim rect As New Rectangle(x, y, boxW, boxH)
             Dim sprite As New SpriteClass
             sprite.SetRect(rect)
             sprite.SetText(m_WordData.word, rect, Me)
             sprite.SetTextFontSize(65 * g_HPerc)
             sprite.SetTextColor(Color.DarkBlue)
             m_WordAreas.Add(sprite)
-            x = x + wpad
+            x = x + boxW
             ' The row wraps only once, which is enough for six words at three per row (two rows of
             ' three).
             If i = row Then
                 x = Me.ClientRectangle.Width * 0.1
-                y = y + hpad
+                y = y + boxH
             End If
 
             m_WordData = m_WordList.NextWord

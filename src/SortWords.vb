@@ -94,8 +94,8 @@ Public Class SortWords
         Dim upperStart As Integer
         Dim lowerStart As Integer
         Dim upperY As Integer
-        Dim shrink As Single
-        Dim segM As Single
+        Dim scaleW As Single
+        Dim scaleH As Single
 
         SetupCommonInterface(Me, False)
         ToogleCommonButtons(g_Profile.m_GameStopBtn(GetMixID), g_Profile.m_NextBtn(GetMixID))
@@ -104,11 +104,11 @@ Public Class SortWords
         m_Background.SetRect(ClientRectangle)
 
         ' Height and width are scaled separately, so sprites stretch with the form's aspect ratio.
-        segM = CSng(m_Background.m_Rect.Height / m_Background.m_OrigH)
-        shrink = CSng(m_Background.m_Rect.Width / m_Background.m_OrigW)
+        scaleH = CSng(m_Background.m_Rect.Height / m_Background.m_OrigH)
+        scaleW = CSng(m_Background.m_Rect.Width / m_Background.m_OrigW)
 
-        m_Door.SetRect(New RectangleF(Point.Empty, New SizeF(m_Door.m_OrigW * shrink, m_Door.m_OrigH * segM)))
-        m_TopOpening.SetRect(New RectangleF(Point.Empty, New SizeF(m_TopOpening.m_OrigW * shrink, m_TopOpening.m_OrigH * segM)))
+        m_Door.SetRect(New RectangleF(Point.Empty, New SizeF(m_Door.m_OrigW * scaleW, m_Door.m_OrigH * scaleH)))
+        m_TopOpening.SetRect(New RectangleF(Point.Empty, New SizeF(m_TopOpening.m_OrigW * scaleW, m_TopOpening.m_OrigH * scaleH)))
 
         upperStart = CInt(Me.ClientRectangle.Width * 0.22)
         lowerStart = CInt((Me.ClientRectangle.Width * 0.22) * ClientRectangle.Width / m_Background.m_Rect.Width)

@@ -268,7 +268,7 @@ Public Class WordSearch
 					If m_Cross.gCrossGrid(i).headId(1) <> -1 Then LIndex = 1
 
 					If LIndex >= 0 Then
-						l = g_SpeechLetterPath + CStr(m_Cross.gCrossGrid(i).LetterSound(LIndex)) + ".wav"
+						l = g_SpeechLetterPath + m_Cross.gCrossGrid(i).LetterSound(LIndex) + ".wav"
 						c = m_Speech.OpenMedia(l)
 						m_Speech.PlayMedia(False, False)
 					End If
