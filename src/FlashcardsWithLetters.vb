@@ -116,18 +116,18 @@ Public Class FlashcardsWithLetters
 
         ' Cards per row: 6 gives 3 and 4 gives 2, each in two rows. 2 cards are forced into one
         ' row of 2.
-        Dim NumY As Integer = m_NumCards / 2
-        If m_NumCards = 2 Then NumY = 2
+        Dim NumPerRow As Integer = m_NumCards / 2
+        If m_NumCards = 2 Then NumPerRow = 2
 
         Dim SpW As Integer
         ' Example with a client width of 800 and 6 cards: SpW = 800*0.55/3 = 147, XMarg = 44, Wd =
         ' 3*147 + 2*44 = 529, and StartX = 400 - 264.5, which rounds to 136.
-        If m_NumCards = 2 Then SpW = (Me.ClientRectangle.Width * 0.3) / NumY
-        If m_NumCards = 4 Then SpW = (Me.ClientRectangle.Width * 0.4) / NumY
-        If m_NumCards = 6 Then SpW = (Me.ClientRectangle.Width * 0.55) / NumY
+        If m_NumCards = 2 Then SpW = (Me.ClientRectangle.Width * 0.3) / NumPerRow
+        If m_NumCards = 4 Then SpW = (Me.ClientRectangle.Width * 0.4) / NumPerRow
+        If m_NumCards = 6 Then SpW = (Me.ClientRectangle.Width * 0.55) / NumPerRow
 
         Dim XMarg As Integer = SpW * 0.3
-        Dim Wd As Integer = (SpW * NumY) + ((NumY - 1) * XMarg)
+        Dim Wd As Integer = (SpW * NumPerRow) + ((NumPerRow - 1) * XMarg)
         Dim StartX As Integer = (Me.ClientRectangle.Width * 0.5) - (Wd * 0.5)
 
         Dim SpH As Integer = Me.ClientRectangle.Height * 0.3
@@ -136,19 +136,19 @@ Public Class FlashcardsWithLetters
 
         ' Drawing from a copy and removing each pick gives distinct letters in a round. g_Alfabet
         ' needs at least m_NumCards entries.
-        Dim m_LetterList As New List(Of String)
+        Dim LetterList As New List(Of String)
         For Each sLetter As String In g_Alfabet
-            m_LetterList.Add(sLetter)
+            LetterList.Add(sLetter)
         Next
 
-        Dim NumCores As Integer = 0
+        Dim NumInRow As Integer = 0
         For i As Integer = 1 To m_NumCards
 
             Dim r As New Rectangle(StartX, StartY, SpW, SpH)
 
-            Dim iR As Integer = m_Rnd.Next(0, m_LetterList.Count)
-            Dim sLetter As String = m_LetterList.Item(iR)
-            m_LetterList.RemoveAt(iR)
+            Dim iR As Integer = m_Rnd.Next(0, LetterList.Count)
+            Dim sLetter As String = LetterList.Item(iR)
+            LetterList.RemoveAt(iR)
 
             Dim p As SpriteClass = LoadLetterImage(Me, sLetter, True, True)
 
@@ -166,9 +166,9 @@ Public Class FlashcardsWithLetters
 
             StartX += SpW + XMarg
 
-            NumCores += 1
-            If NumCores = NumY Then
-                NumCores = 0
+            NumInRow += 1
+            If NumInRow = NumPerRow Then
+                NumInRow = 0
                 StartY += Me.ClientRectangle.Height * 0.4
                 StartX = (Me.ClientRectangle.Width * 0.5) - (Wd * 0.5)
             End If

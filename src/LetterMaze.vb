@@ -293,7 +293,7 @@ Public Class LetterMaze
         Dim eX As Integer
         Dim eY As Integer
         Dim rndMove As Integer
-        Dim okList As Boolean
+        Dim okMove As Boolean
 
         m_CorrectIndex = 0
 
@@ -331,26 +331,26 @@ Public Class LetterMaze
                 If rndMove = 1 Then nextPos = curPos - m_NumLetters
                 If rndMove = 2 Then nextPos = curPos + m_NumLetters
 
-                okList = True
+                okMove = True
                 ' A right step cannot wrap into the next row, because the outer loop only runs
                 ' while the current column is before the last.
                 If nextPos >= 0 And nextPos < m_TableLetters.Count Then
 
                     ' Refuse a cell already on the path.
-                    If m_TableLetters(nextPos).m_Text = m_CorrectLetter Then okList = False
+                    If m_TableLetters(nextPos).m_Text = m_CorrectLetter Then okMove = False
 
                     'Not same letter in both direction ahead
                     If rndMove > 0 And nextPos - 1 > 0 Then
                         ' For an up or down step, the cell left of the target must not be on the
                         ' path either, so the new cell does not touch the path from the side.
-                        If m_TableLetters(nextPos - 1).m_Text = m_CorrectLetter Then okList = False
+                        If m_TableLetters(nextPos - 1).m_Text = m_CorrectLetter Then okMove = False
                     End If
 
                 Else
-                    okList = False
+                    okMove = False
                 End If
 
-                If okList Then Exit While
+                If okMove Then Exit While
 
             End While
 

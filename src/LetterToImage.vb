@@ -107,17 +107,17 @@ Public Class LetterToImage
         Dim tmpWord As WordDataClass
         Dim tmpImage As SpriteClass
         Dim good As Boolean
-        Dim titleH As Integer
+        Dim imageH As Integer
         Dim useCaps As Boolean
 
         CleanUpSpriteList(m_Images)
 
-        titleH = Me.ClientRectangle.Height * 0.2
+        imageH = Me.ClientRectangle.Height * 0.2
 
         Dim stackW As Integer = Me.ClientRectangle.Width
         Dim stackH As Integer = Me.ClientRectangle.Height
 
-        Dim randomStack() As Integer = {4, 6, 10}
+        Dim imageCounts() As Integer = {4, 6, 10}
 
         Dim i As Integer
 
@@ -137,10 +137,10 @@ Public Class LetterToImage
         End If
 
         If g_Profile.m_Level(GetMixID()) = 3 Then
-            m_NumImages = randomStack(m_Rnd.Next(0, 3))
+            m_NumImages = imageCounts(m_Rnd.Next(0, 3))
         End If
 
-        For pCorrQuest As Integer = 1 To m_NumImages
+        For pNum As Integer = 1 To m_NumImages
 
             tmpWord = m_WordList.NextWord
 
@@ -151,7 +151,7 @@ Public Class LetterToImage
             tmpImage.LoadSound(g_SpeechLetterPath & tmpWord.letterSound(0) & ".wav")
 
             ' Pictures start at a fifth of the client height.
-            tmpImage.SetHeight(titleH, True)
+            tmpImage.SetHeight(imageH, True)
             ' 0 means not yet spoken; SayWordTimer_Tick sets 1, and Paint then shows the picture
             ' instead of the bubble.
             tmpImage.m_ID = 0

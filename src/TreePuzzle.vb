@@ -246,7 +246,7 @@ Public Class TreePuzzle
         l.PlaceInRect(rlContent, 0, True)
         li.PlaceInRect(riContent, 0, True)
 
-        Dim whitepen As New Pen(Drawing.Color.Black, 2)
+        Dim blackPen As New Pen(Drawing.Color.Black, 2)
         Dim mainContent As New RectangleF(0, 0, m_ImagePosRect.Width, m_ImagePosRect.Height)
         m_Frame.m_Rect = mainContent
         m_Frame.Draw(g, False)
@@ -258,10 +258,10 @@ Public Class TreePuzzle
         mainContent.Height = m_ImagePosRect.Height * 0.96
 
         g.FillRectangle(Brushes.White, mainContent)
-        g.DrawRectangle(whitepen, Rectangle.Round(mainContent))
+        g.DrawRectangle(blackPen, Rectangle.Round(mainContent))
 
-        g.DrawRectangle(whitepen, New Rectangle(1, 1, m_ImagePosRect.Width - 2, m_ImagePosRect.Height - 2))
-        whitepen.Dispose()
+        g.DrawRectangle(blackPen, New Rectangle(1, 1, m_ImagePosRect.Width - 2, m_ImagePosRect.Height - 2))
+        blackPen.Dispose()
 
         l.Draw(g, False)
         li.Draw(g, False)
@@ -286,7 +286,7 @@ Public Class TreePuzzle
 
         Dim bm As New Bitmap(m_ImagePosRect.Width, m_ImagePosRect.Height)
         Dim g As Graphics = Graphics.FromImage(bm)
-        Dim whitepen As New Pen(Drawing.Color.Black, 2)
+        Dim blackPen As New Pen(Drawing.Color.Black, 2)
         Dim mainContent As New RectangleF(0, 0, m_ImagePosRect.Width, m_ImagePosRect.Height)
         m_Frame.SetRect(mainContent)
         m_Frame.Draw(g, False)
@@ -297,10 +297,10 @@ Public Class TreePuzzle
         mainContent.Height = m_ImagePosRect.Height * 0.96
 
         g.FillRectangle(Brushes.White, mainContent)
-        g.DrawRectangle(whitepen, Rectangle.Round(mainContent))
+        g.DrawRectangle(blackPen, Rectangle.Round(mainContent))
 
-        g.DrawRectangle(whitepen, New Rectangle(1, 1, m_ImagePosRect.Width - 2, m_ImagePosRect.Height - 2))
-        whitepen.Dispose()
+        g.DrawRectangle(blackPen, New Rectangle(1, 1, m_ImagePosRect.Width - 2, m_ImagePosRect.Height - 2))
+        blackPen.Dispose()
 
         Dim w As Single = 0
         Dim h As Single = 0

@@ -200,7 +200,7 @@ Public Class Alphabet : Inherits GameBaseForm
     End Sub
     Private Sub MissingLetterForm_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         ' Uppercased so either case of the key matches.
-        Dim aUCKey As Char = CChar(UCase(e.KeyChar))
+        Dim aUCKey As Char = UCase(e.KeyChar)
         If Not Char.IsLetter(aUCKey) Then Exit Sub
         If CStr(aUCKey) = " " Or CStr(aUCKey) = "" Then Exit Sub
         If aUCKey = UCase(GetActiveLetter()) Then

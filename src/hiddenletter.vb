@@ -323,7 +323,7 @@ Public Class HiddenLetter
             If aRnd.Next(1, 3) = 1 Then
                 aExNewSprite.m_Rect.X = aRect.X - aExNewSprite.m_Rect.Width * 0.1
             End If
-            aExNewSprite.m_Rect.Y = CSng(aRect.Y)
+            aExNewSprite.m_Rect.Y = aRect.Y
             m_SelectLetters.Add(aExNewSprite)
         Next
 
