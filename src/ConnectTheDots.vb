@@ -184,16 +184,16 @@ Public Class ConnectTheDots
     Private Sub SavePositions()
         ' Writes the same ID/X/Y records that LoadPositions reads, using each dot's current
         ' on-screen rectangle.
-        Dim aOpenFileDia As New SaveFileDialog
+        Dim aSaveFileDia As New SaveFileDialog
 
-        aOpenFileDia.FileName = m_Word.word + ".dat"
-        aOpenFileDia.InitialDirectory = g_DataPath + "connectthedots\"
-        aOpenFileDia.CheckPathExists = True
-        aOpenFileDia.Filter = "dat(*.dat)|*.dat"
+        aSaveFileDia.FileName = m_Word.word + ".dat"
+        aSaveFileDia.InitialDirectory = g_DataPath + "connectthedots\"
+        aSaveFileDia.CheckPathExists = True
+        aSaveFileDia.Filter = "dat(*.dat)|*.dat"
 
-        If (aOpenFileDia.ShowDialog() = Windows.Forms.DialogResult.OK) Then
+        If (aSaveFileDia.ShowDialog() = Windows.Forms.DialogResult.OK) Then
             Try
-                Dim aStreamWriter As New System.IO.StreamWriter(aOpenFileDia.FileName, False, System.Text.Encoding.UTF8)
+                Dim aStreamWriter As New System.IO.StreamWriter(aSaveFileDia.FileName, False, System.Text.Encoding.UTF8)
                 For Each aItem As SpriteClass In m_PosList
                     aStreamWriter.WriteLine(aItem.m_ID.ToString)
                     aStreamWriter.WriteLine(aItem.m_Rect.X)
@@ -207,7 +207,7 @@ Public Class ConnectTheDots
                 MsgBox("Internal Error. SavePositions: " + ex.Message, MsgBoxStyle.Critical, g_Title)
             End Try
         End If
-        aOpenFileDia.Dispose()
+        aSaveFileDia.Dispose()
     End Sub
 
     '-----------------------------------------------------------------------------

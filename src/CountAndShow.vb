@@ -104,26 +104,26 @@ Public Class CountAndShow
         SetMarkerPos()
 
         'get numbers on screen
-        Dim mNumbersNumber As Integer = 4
+        Dim maxNumber As Integer = 4
         Select Case g_Profile.m_Level(GetMixID())
             Case 0
-                mNumbersNumber = 4
+                maxNumber = 4
             Case 1
-                mNumbersNumber = 6
+                maxNumber = 6
             Case 2
-                mNumbersNumber = 9
+                maxNumber = 9
             Case Else
-                mNumbersNumber = 9
+                maxNumber = 9
         End Select
 
         Dim i As Integer = 1
         Dim number As Integer
-        ' Draws three distinct numbers from 1 to mNumbersNumber, one per section. This loop only
-        ' ends if mNumbersNumber is at least 3; level 0 picks three of 1 to 4.
+        ' Draws three distinct numbers from 1 to maxNumber, one per section. This loop only
+        ' ends if maxNumber is at least 3; level 0 picks three of 1 to 4.
         Do
-            ' Random.Next excludes its upper bound, so the +1 makes mNumbersNumber itself
+            ' Random.Next excludes its upper bound, so the +1 makes maxNumber itself
             ' possible.
-            Dim rndNumber As Integer = m_Rnd.Next(1, mNumbersNumber + 1)
+            Dim rndNumber As Integer = m_Rnd.Next(1, maxNumber + 1)
             Dim bNewNumber As Boolean = True
             For Each number In m_NumberList
                 If rndNumber = number Then
@@ -165,8 +165,8 @@ Public Class CountAndShow
         Dim files() As IO.FileInfo = dir.GetFiles(m_ThemeName + "*.png")
         Array.Sort(files, Function(a, b) StringComparer.OrdinalIgnoreCase.Compare(a.Name, b.Name))
         ' Every file starting with the theme name becomes one frame, in name order.
-        For Each m_File As IO.FileInfo In files
-            m_Image.Load(m_File.FullName, g_WPerc, g_HPerc, Me)
+        For Each aFile As IO.FileInfo In files
+            m_Image.Load(aFile.FullName, g_WPerc, g_HPerc, Me)
         Next
 
         m_Image.SetHeight(CInt(Me.ClientRectangle.Height * 0.7), True)

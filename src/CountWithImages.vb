@@ -11,7 +11,7 @@ Public Class CountWithImages : Inherits GameBaseForm
     Private m_Equal As SpriteClass = New SpriteClass
     Private m_Question As SpriteClass = New SpriteClass
     Private m_AnsNumber As SpriteClass = New SpriteClass
-    Private m_IsAdddition As Boolean = True
+    Private m_IsAddition As Boolean = True
     Private m_CorrectNum As Integer
 
     Private m_BgColor As Color = Color.LightBlue
@@ -153,10 +153,10 @@ Public Class CountWithImages : Inherits GameBaseForm
         If (CommonModule.g_Profile.m_Level(GetMixID) = 1) Then aRange = 6
         If (CommonModule.g_Profile.m_Level(GetMixID) = 2) Then aRange = 9
 
-        m_IsAdddition = True
+        m_IsAddition = True
         ' Subtraction only appears from level 2, on about half the rounds.
         If (CommonModule.g_Profile.m_Level(GetMixID) > 1) Then
-            If (m_Rnd.Next(0, 2) <> 0) Then m_IsAdddition = False
+            If (m_Rnd.Next(0, 2) <> 0) Then m_IsAddition = False
         End If
 
         m_Plus.m_bVisible = False
@@ -170,14 +170,14 @@ Public Class CountWithImages : Inherits GameBaseForm
         Do
             aNum1 = m_Rnd.Next(1, aRange + 1)
             aNum2 = m_Rnd.Next(1, aRange + 1)
-            If (m_IsAdddition) Then
+            If (m_IsAddition) Then
                 m_CorrectNum = aNum1 + aNum2
             Else
                 m_CorrectNum = aNum1 - aNum2
             End If
         Loop While (m_CorrectNum <= 0 Or m_CorrectNum > aRange)
 
-        If (m_IsAdddition) Then m_Plus.m_bVisible = True Else m_Minus.m_bVisible = True
+        If (m_IsAddition) Then m_Plus.m_bVisible = True Else m_Minus.m_bVisible = True
         ' CreateImages appends to the list, so the old round's sprites must be released first.
         CommonModule.CleanUpSpriteList(m_LeftImages)
         CommonModule.CleanUpSpriteList(m_RightImages)

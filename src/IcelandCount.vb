@@ -93,12 +93,12 @@ Public Class IcelandCount
             aNumber = m_Rnd.Next(1, 9 + 1)
         End If
 
-        ' Picks one of four item folders; aItemsPerStage holds, for each item, the frame on which
+        ' Picks one of four item folders; aSplashFrames holds, for each item, the frame on which
         ' the splash sound plays.
         Dim aItem As Integer = m_Rnd.Next(1, 4 + 1)
         Dim aItemFolder As String = "item" & aItem.ToString
         Dim aPath As String = AppPath() & "gfx\icelandcount\" & aItemFolder & "\"
-        Dim aItemsPerStage() As Integer = {5, 2, 5, 3}
+        Dim aSplashFrames() As Integer = {5, 2, 5, 3}
         Dim aOffSet As Integer = 0
         ' Six or fewer items start at the middle row and fill the lower two rows; seven or more
         ' start at cell 0. Either way aOffSet + i stays within 0 to 8.
@@ -115,7 +115,7 @@ Public Class IcelandCount
             ' IDs here start at 0; the answer is checked against m_Images.Count, not an ID.
             aImage.m_ID = i
             aImage.m_bActive = True
-            aImage.m_Data(0) = aItemsPerStage(aItem - 1)
+            aImage.m_Data(0) = aSplashFrames(aItem - 1)
 
             ' The first item says the item's name and each later one its count, so the row is
             ' counted aloud as each item finishes.
@@ -188,7 +188,7 @@ Public Class IcelandCount
                 For Each aImage As SpriteClass In m_Images
                     If aImage.m_bActive Then
                         If aImage.NextFrame(False) Then
-                            ' The splash plays on the stage frame taken from aItemsPerStage.
+                            ' The splash plays on the stage frame taken from aSplashFrames.
                             If aImage.GetFrame = aImage.m_Data(0) Then
                                 m_SplashSound.PlayMedia()
                             End If

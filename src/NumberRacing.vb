@@ -125,7 +125,7 @@ Public Class NumberRacing
         If g_Profile.m_Level(Me.GetMixID()) = 2 Then num_types = 9
 
         x = 0
-        For i = 0 To 3
+        For i = 0 To NUM_CARS - 1
             s = New SpriteClass
             num = New SpriteClass
             nr = m_Rnd.Next(1, 3)
@@ -182,7 +182,7 @@ Public Class NumberRacing
 
     Private Sub UpdateLogic()
         Dim x As Integer
-        Dim allwaysVisible As Boolean = True
+        Dim noCarOnScreen As Boolean = True
         Dim crashed As Boolean = False
         Dim i As Integer
 
@@ -190,9 +190,9 @@ Public Class NumberRacing
 
             m_Cars(x).Update()
             ' Only visible cars whose right edge has reached m_ISideWidth are moved on screen. If
-            ' none qualify, allwaysVisible stays True and the round ends.
+            ' none qualify, noCarOnScreen stays True and the round ends.
             If (m_Cars(x).m_Rect.Right >= m_ISideWidth) AndAlso (m_Cars(x).m_bVisible) Then
-                allwaysVisible = False
+                noCarOnScreen = False
                 ' A crash happens when the car's nose passes 30% into the gate while its number is
                 ' still unanswered.
                 If m_Cars(x).m_Rect.Right > _
@@ -242,8 +242,8 @@ Public Class NumberRacing
         Next
 
         ' A finished round restarts after 1 second and a crash after 4 seconds. A crash always
-        ' sets allwaysVisible to False, so it takes the 4-second branch.
-        If allwaysVisible Then
+        ' sets noCarOnScreen to False, so it takes the 4-second branch.
+        If noCarOnScreen Then
             Me.NewGameTimer.Interval = 1000
             Me.NewGameTimer.Tag = 0
         Else
@@ -251,7 +251,7 @@ Public Class NumberRacing
             Me.NewGameTimer.Tag = 3
         End If
 
-        If allwaysVisible Or crashed Then
+        If noCarOnScreen Or crashed Then
             m_UpdateTimer.Stop()
             Me.NewGameTimer.Start()
         End If

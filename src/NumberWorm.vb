@@ -64,7 +64,7 @@ Inherits GameBaseForm
                     End If
                 End If
                 ' Legs get three extra frames, which are cycled during the walk.
-                If i = 5 Then
+                If i = WormPart.LEG Then
                     tempSprite.Load(AppPath() & "gfx\numberworm\part" & i & "b.png", g_WPerc, g_HPerc, Me)
                     tempSprite.Load(AppPath() & "gfx\numberworm\part" & i & "c.png", g_WPerc, g_HPerc, Me)
                     tempSprite.Load(AppPath() & "gfx\numberworm\part" & i & "d.png", g_WPerc, g_HPerc, Me)
@@ -211,7 +211,7 @@ Inherits GameBaseForm
         ' Only parts 0 to 4 are shuffled. Legs are added after the shuffle so they are always the
         ' last part asked for.
         ShuffleList(m_FindTypeList)
-        m_FindTypeList.Add(5)
+        m_FindTypeList.Add(WormPart.LEG)
         Dim maxNum As Integer = 9
         If g_Profile.m_Level(GetMixID) = 0 Then
             maxNum = 4
@@ -349,17 +349,17 @@ Inherits GameBaseForm
 
     Private Function GetTypeString(ByVal anIndex As Integer)
         Select Case anIndex
-            Case 0
+            Case WormPart.EYE
                 Return "eye"
-            Case 1
+            Case WormPart.EAR
                 Return "ear"
-            Case 2
+            Case WormPart.MOUTH
                 Return "mouth"
-            Case 3
+            Case WormPart.ANTENNA
                 Return "antenna"
-            Case 4
+            Case WormPart.DOT
                 Return "dot"
-            Case 5
+            Case WormPart.LEG
                 Return "leg"
         End Select
         ' An unknown index gives an empty name and so a clip file name without a part.
@@ -377,7 +377,7 @@ Inherits GameBaseForm
         ' The walk goes on while the music plays or until the worm has left the right edge,
         ' whichever ends later.
         If m_WalkMusic.IsPlaying() Or m_Worm.m_Rect.X < ClientRectangle.Width Then
-            For Each spr As SpriteClass In m_AllParts.Item(5)
+            For Each spr As SpriteClass In m_AllParts.Item(WormPart.LEG)
                 spr.NextFrame(True, True)
             Next
             Dim oldX As Integer = CInt(m_Worm.m_Rect.X)
