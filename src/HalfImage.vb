@@ -215,14 +215,14 @@ Public Class HalfImage
         ' (600-350)*0.1 = 25.
         Dim xStart As Integer = (ClientRectangle.Width - TotWidth) * 0.5
         Dim yStart As Integer = (ClientRectangle.Height - TotHeight) * 0.1
-        Dim yCenter As Integer = ClientRectangle.Height
+        Dim clientHeight As Integer = ClientRectangle.Height
 
         'Move list pos to center of control
         For a As Integer = 0 To m_TopPosList.Count - 1
             ' Only X from the loop is kept. The rows sit yStart above and below the vertical
             ' middle, so the top row is at y 100 and the lower row at y 325 in the example.
-            m_TopPosList(a) = New Rectangle(m_TopPosList(a).X + xStart, yCenter * 0.5 - im_height - yStart, im_width, im_height)
-            m_LowPosList(a) = New Rectangle(m_LowPosList(a).X + xStart, yCenter * 0.5 + yStart, im_width, im_height)
+            m_TopPosList(a) = New Rectangle(m_TopPosList(a).X + xStart, clientHeight * 0.5 - im_height - yStart, im_width, im_height)
+            m_LowPosList(a) = New Rectangle(m_LowPosList(a).X + xStart, clientHeight * 0.5 + yStart, im_width, im_height)
         Next
 
         m_ImgFrame.FitToRect(New RectangleF(0, 0, im_width, im_height))

@@ -74,8 +74,8 @@ Public Class MakeSameImage
     End Sub
 
     Private Sub SetupForm()
-        Dim screenW As Integer
-        Dim screenH As Integer
+        Dim centerX As Integer
+        Dim centerY As Integer
         Dim space As Integer
 
         Me.SetupCommonInterface(Me, False)
@@ -83,16 +83,16 @@ Public Class MakeSameImage
         Me.ToogleCommonButtons(g_Profile.m_GameStopBtn(Me.GetMixID), g_Profile.m_NextBtn(Me.GetMixID), False, False)
         Me.ToogleCommonExtras(False, g_Profile.m_Mascot(Me.GetMixID))
 
-        screenW = Me.ClientRectangle.Width * 0.5
-        screenH = Me.ClientRectangle.Height * 0.5
+        centerX = Me.ClientRectangle.Width * 0.5
+        centerY = Me.ClientRectangle.Height * 0.5
 
         space = Me.ClientRectangle.Width * 0.015
 
         m_OrigImage.SetHeight(Me.ClientRectangle.Height * 0.6, True)
-        m_OrigImage.SetPos(screenW - m_OrigImage.m_Rect.Width - space, Me.ClientRectangle.Height * 0.1)
+        m_OrigImage.SetPos(centerX - m_OrigImage.m_Rect.Width - space, Me.ClientRectangle.Height * 0.1)
 
         m_TargetImage.SetHeight(Me.ClientRectangle.Height * 0.6, True)
-        m_TargetImage.SetPos(screenW + space, m_OrigImage.m_Rect.Y)
+        m_TargetImage.SetPos(centerX + space, m_OrigImage.m_Rect.Y)
 
         m_ImageFrame.SetHeight(m_OrigImage.m_Rect.Height + 1, True)
 

@@ -24,15 +24,15 @@ Public Class RemoveWrong
         Dim aFilenames() As String = {"memvehicles", "memflowers", "memmushrooms", "memclothes", "memfurniture", "membirds"}
 
         For Each aListName In aFilenames
-            Dim m_WordList As New WordList
+            Dim aWordList As New WordList
             ' If any list fails to load, the form closes before graphics or sounds are loaded, so
             ' none of the later setup runs.
-            If m_WordList.LoadWordList(g_WordListPath & aListName & ".dat", False) = False Then
+            If aWordList.LoadWordList(g_WordListPath & aListName & ".dat", False) = False Then
                 Me.Close()
                 Return
             End If
-            m_WordList.Shuffle()
-            m_WordLists.Add(m_WordList)
+            aWordList.Shuffle()
+            m_WordLists.Add(aWordList)
         Next
 
         LoadGfx()

@@ -167,12 +167,12 @@ Partial Public Class Scratch
     End Sub
 
     Private Sub Scratch_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
-        ScratchUnder(CInt(e.X), CInt(e.Y))
+        ScratchUnder(e.X, e.Y)
     End Sub
 
     Private Sub Scratch_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            ScratchUnder(CInt(e.X), CInt(e.Y))
+            ScratchUnder(e.X, e.Y)
         End If
     End Sub
 

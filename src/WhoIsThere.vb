@@ -57,7 +57,7 @@ Public Class WhoIsThere
         ToogleCommonExtras(False, False)
     End Sub
     Public Overrides Sub NewGame()
-        Dim ColCount() As Integer
+        Dim ImageCounts() As Integer
         Dim MaxCols As Integer
         Dim XC As Integer
         Dim Spr As SpriteClass
@@ -76,18 +76,18 @@ Public Class WhoIsThere
             ' random, so the index must stay within 0 to 2.
             m_NumImages = 12
 
-            ColCount = {6, 9, 12}
+            ImageCounts = {6, 9, 12}
             If g_Profile.m_Level(GetMixID) = 0 Then
-                m_NumImages = ColCount(0)
+                m_NumImages = ImageCounts(0)
             End If
             If g_Profile.m_Level(GetMixID) = 1 Then
-                m_NumImages = ColCount(1)
+                m_NumImages = ImageCounts(1)
             End If
             If g_Profile.m_Level(GetMixID) = 2 Then
-                m_NumImages = ColCount(2)
+                m_NumImages = ImageCounts(2)
             End If
             If g_Profile.m_Level(GetMixID) = 3 Then
-                m_NumImages = ColCount(m_Rnd.Next(0, 3))
+                m_NumImages = ImageCounts(m_Rnd.Next(0, 3))
             End If
             XC = 0
             MaxCols = 3
