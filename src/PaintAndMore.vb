@@ -755,8 +755,8 @@ Public Class PaintAndMore : Inherits GameBaseForm
             Case PlayEvent.NEXTFRAME
                 m_PlayTimer.Tag += 1
                 m_PlayTimer.Interval = 1
-                ' 5 matches NUM_FRAMES; reaching it ends the show.
-                If (m_PlayTimer.Tag >= 5) Then
+                ' Reaching NUM_FRAMES ends the show.
+                If (m_PlayTimer.Tag >= NUM_FRAMES) Then
                     m_PlayEvent = PlayEvent.ENDPLAY
                 Else
                     m_PlayEvent = PlayEvent.PREP
@@ -801,7 +801,7 @@ Public Class PaintAndMore : Inherits GameBaseForm
     Private Function LoadScene(aFilePath As String) As Boolean
         Dim f As New System.IO.FileInfo(aFilePath), sr As System.IO.StreamReader, dir As String, rf As String, i As Integer
         Dim img As Bitmap, ln As String, name As String, snd As String, cls As SpriteClass
-        Dim [type] As Integer, numf As Integer, fi As Integer, xPos As Single, yPos As Single, path As String
+        Dim frameId As Integer, numf As Integer, sizeId As Integer, xPos As Single, yPos As Single, path As String
 
         If Not f.Exists Then Return False
         ClearScene()
@@ -833,8 +833,8 @@ Public Class PaintAndMore : Inherits GameBaseForm
                 ' A missing animation image ends the read, and later animation entries are
                 ' skipped.
                 If System.IO.File.Exists(dir & ln) = False Then Exit Do
-                [type] = sr.ReadLine()
-                fi = sr.ReadLine()
+                frameId = sr.ReadLine()
+                sizeId = sr.ReadLine()
                 numf = sr.ReadLine()
                 xPos = sr.ReadLine()
                 yPos = sr.ReadLine()
@@ -854,9 +854,9 @@ Public Class PaintAndMore : Inherits GameBaseForm
                 snd &= name & ".wav"
                 cls.LoadSound(snd)
                 cls.m_RestartAnim = True
-                cls.m_ID = [type]
-                cls.m_Data(0) = fi
-                SetStampSize(cls, CType(fi, DrawSize))
+                cls.m_ID = frameId
+                cls.m_Data(0) = sizeId
+                SetStampSize(cls, CType(sizeId, DrawSize))
                 cls.SetPos(xPos, yPos)
                 m_Animations.Add(cls)
             Loop
@@ -1010,8 +1010,8 @@ Public Class PaintAndMore : Inherits GameBaseForm
     ''' move of 90 across and 30 down, the step is 9, giving 11 circles with y rising 3 each time.
     ''' </summary>
     Private Sub DrawBrushPoints(aNewX As Integer, aNewY As Integer)
-        Dim xOff As Integer = 1, yOff As Integer = 1, w As Integer, x As Integer, sW As Single
-        Dim sY As Single, h As Single, y As Integer, sH As Single, newX As Single
+        Dim xOff As Integer = 1, yOff As Integer = 1, w As Integer, x As Integer, sX As Single
+        Dim sY As Single, h As Single, y As Integer, sH As Single, stepY As Single
         Dim i As Integer
         ' Sign of the step, so the loop walks toward the new point in either direction.
         If (aNewX < m_LastPoint.X) Then xOff = -1
@@ -1030,12 +1030,12 @@ Public Class PaintAndMore : Inherits GameBaseForm
                 sY += (sH * yOff)
             Next
         Else
-            sW = m_LastPoint.X
-            newX = m_BrushPen.Width * 0.75
-            sH = (x / y) * newX
-            For i = m_LastPoint.Y To aNewY Step CInt(newX * yOff)
-                m_DrawGfx.DrawEllipse(m_BrushPen, sW - w, i - w, m_BrushPen.Width, m_BrushPen.Width)
-                sW += (sH * xOff)
+            sX = m_LastPoint.X
+            stepY = m_BrushPen.Width * 0.75
+            sH = (x / y) * stepY
+            For i = m_LastPoint.Y To aNewY Step CInt(stepY * yOff)
+                m_DrawGfx.DrawEllipse(m_BrushPen, sX - w, i - w, m_BrushPen.Width, m_BrushPen.Width)
+                sX += (sH * xOff)
             Next
         End If
     End Sub

@@ -245,15 +245,15 @@ Public Class TeddyTrain
 			lPossibleList.Add(i)
 		Next
 
-		Dim lPosX As Integer = m_Rnd.Next(0, lPossibleList.Count)
-		m_Train.m_Data(0) = lPossibleList(lPosX)
+		Dim lIndex As Integer = m_Rnd.Next(0, lPossibleList.Count)
+		m_Train.m_Data(0) = lPossibleList(lIndex)
 
 		For Each lSprite As SpriteClass In m_WagonList
-			lSprite.m_Data(0) = lPossibleList(lPosX)
-			lPossibleList.RemoveAt(lPosX)
+			lSprite.m_Data(0) = lPossibleList(lIndex)
+			lPossibleList.RemoveAt(lIndex)
 
-			lPosX = m_Rnd.Next(0, lPossibleList.Count)
-			lSprite.m_Data(1) = lPossibleList(lPosX)
+			lIndex = m_Rnd.Next(0, lPossibleList.Count)
+			lSprite.m_Data(1) = lPossibleList(lIndex)
 		Next
 
 	End Sub

@@ -219,8 +219,8 @@ Public Class TeddyDress
         SetupDestPos()
         SetupSourcePos()
         ' Needs m_TypeSourceList, so this must come after SetupSourcePos.
-        m_BgFrame.SetWidth(CInt(m_TypeSourceList(5).Width * 0.6), True)
-        m_BgFrame.CenterRect(m_TypeSourceList(5))
+        m_BgFrame.SetWidth(CInt(m_TypeSourceList(DressPart.BACKGROUNDS).Width * 0.6), True)
+        m_BgFrame.CenterRect(m_TypeSourceList(DressPart.BACKGROUNDS))
 
         Dim width As Integer = 0
         For Each sprite As SpriteClass In m_SmallBgImages
@@ -318,8 +318,8 @@ Public Class TeddyDress
 
         If m_SndFiles.Count = 0 Then Return
 
-        Dim basFile As String = m_SndFiles(m_Rnd.Next(0, m_SndFiles.Count))
-        m_DressSnd.OpenMedia(basFile)
+        Dim sndFile As String = m_SndFiles(m_Rnd.Next(0, m_SndFiles.Count))
+        m_DressSnd.OpenMedia(sndFile)
         m_DressSnd.PlayMedia(False, False)
 
     End Sub
